@@ -363,7 +363,7 @@ Partial Class frmmain
         Me.cmdPlayInOutTransitions.Image = My.Resources.Resources.InOut32
         Me.cmdPlayInOutTransitions.Location = New System.Drawing.Point(194, 3)
         Me.cmdPlayInOutTransitions.Name = "cmdPlayInOutTransitions"
-        Me.cmdPlayInOutTransitions.PaletteMode = GraphicsUI.UIPaletteMode.Control
+        Me.cmdPlayInOutTransitions.PaletteMode = GraphicsUI.PaletteMode.Control
         Me.cmdPlayInOutTransitions.Size = New System.Drawing.Size(33, 24)
         Me.cmdPlayInOutTransitions.TabIndex = 3
         Me.ToolTip1.SetToolTip(Me.cmdPlayInOutTransitions, "播放入场/出场转场")
@@ -383,7 +383,7 @@ Partial Class frmmain
         Me.cmdPlayTransitions.Image = My.Resources.Resources.Play32
         Me.cmdPlayTransitions.Location = New System.Drawing.Point(155, 3)
         Me.cmdPlayTransitions.Name = "cmdPlayTransitions"
-        Me.cmdPlayTransitions.PaletteMode = GraphicsUI.UIPaletteMode.Control
+        Me.cmdPlayTransitions.PaletteMode = GraphicsUI.PaletteMode.Control
         Me.cmdPlayTransitions.Size = New System.Drawing.Size(33, 24)
         Me.cmdPlayTransitions.TabIndex = 2
         Me.ToolTip1.SetToolTip(Me.cmdPlayTransitions, "播放入场转场")
@@ -402,7 +402,7 @@ Partial Class frmmain
         Me.cmdDeleteObject.Image = My.Resources.Resources.minus
         Me.cmdDeleteObject.Location = New System.Drawing.Point(34, 3)
         Me.cmdDeleteObject.Name = "cmdDeleteObject"
-        Me.cmdDeleteObject.PaletteMode = GraphicsUI.UIPaletteMode.Control
+        Me.cmdDeleteObject.PaletteMode = GraphicsUI.PaletteMode.Control
         Me.cmdDeleteObject.Size = New System.Drawing.Size(24, 24)
         Me.cmdDeleteObject.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdDeleteObject, "删除所选图层")
@@ -421,7 +421,7 @@ Partial Class frmmain
         Me.cmdAddObject.Image = My.Resources.Resources.plus
         Me.cmdAddObject.Location = New System.Drawing.Point(4, 3)
         Me.cmdAddObject.Name = "cmdAddObject"
-        Me.cmdAddObject.PaletteMode = GraphicsUI.UIPaletteMode.Control
+        Me.cmdAddObject.PaletteMode = GraphicsUI.PaletteMode.Control
         Me.cmdAddObject.Size = New System.Drawing.Size(24, 24)
         Me.cmdAddObject.TabIndex = 0
         Me.ToolTip1.SetToolTip(Me.cmdAddObject, "新建图层")

@@ -123,6 +123,7 @@ Public Class GraphicsSettings
 
     Public Sub Save()
         ' Write errors are not caught here, so they reach the caller.
+        System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(m_Path))
         m_XML.Save(m_Path)
     End Sub
 End Class

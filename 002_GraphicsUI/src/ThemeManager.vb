@@ -77,7 +77,7 @@ Public Class ThemeManager
                     c.ForeColor = Color.White
                 End If
             ElseIf TypeOf c Is ToolStrip Then
-                c.BackColor = Color.Black
+                DirectCast(c, ToolStrip).BackColor = Color.Black
             End If
         Next
     End Sub

@@ -70,7 +70,7 @@ Partial Class frmFontDialog
         Me.cmdApply.ForeColor = System.Drawing.Color.White
         Me.cmdApply.Location = New System.Drawing.Point(7, 7)
         Me.cmdApply.Name = "cmdApply"
-        Me.cmdApply.PaletteMode = GraphicsUI.ThemeTarget.Inherit
+        Me.cmdApply.PaletteMode = GraphicsUI.PaletteMode.Inherit
         Me.cmdApply.Size = New System.Drawing.Size(75, 33)
         Me.cmdApply.TabIndex = 2
         Me.cmdApply.Text = "应用"
@@ -90,7 +90,7 @@ Partial Class frmFontDialog
         Me.cmdCancel.ForeColor = System.Drawing.Color.White
         Me.cmdCancel.Location = New System.Drawing.Point(601, 7)
         Me.cmdCancel.Name = "cmdCancel"
-        Me.cmdCancel.PaletteMode = GraphicsUI.ThemeTarget.Inherit
+        Me.cmdCancel.PaletteMode = GraphicsUI.PaletteMode.Inherit
         Me.cmdCancel.Size = New System.Drawing.Size(106, 33)
         Me.cmdCancel.TabIndex = 1
         Me.cmdCancel.Text = "取消"
@@ -109,7 +109,7 @@ Partial Class frmFontDialog
         Me.cmdOK.ForeColor = System.Drawing.Color.White
         Me.cmdOK.Location = New System.Drawing.Point(520, 7)
         Me.cmdOK.Name = "cmdOK"
-        Me.cmdOK.PaletteMode = GraphicsUI.ThemeTarget.Inherit
+        Me.cmdOK.PaletteMode = GraphicsUI.PaletteMode.Inherit
         Me.cmdOK.Size = New System.Drawing.Size(75, 33)
         Me.cmdOK.TabIndex = 0
         Me.cmdOK.Text = "OK"

@@ -19,7 +19,7 @@ Public Class frmFontDialog
     ''' EditFont must be set before the form is shown, because Load reads m_Font directly.
     ''' </summary>
     Private Sub frmTitleFont_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-        Call SetupForm(Me)
+        Call ThemeManager.SetupForm(Me)
 
         Call FillFonts()
         Call FillSizes()

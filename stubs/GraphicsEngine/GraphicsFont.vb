@@ -99,8 +99,8 @@ Namespace GraphicsEngine
         Public Shared Function GetInstalledFonts() As GraphicsFontBase()
             Dim ret As New List(Of GraphicsFontBase)
             Using fonts As New InstalledFontCollection
-                For Each f As FontFamily In fonts.Families
-                    ret.Add(New GraphicsFontBase(f.Name, GraphicsFontStretch.Normal))
+                For Each name As String In fonts.Families.Select(Function(f) f.Name).Distinct()
+                    ret.Add(New GraphicsFontBase(name, GraphicsFontStretch.Normal))
                 Next
             End Using
             Return ret.ToArray
