@@ -248,6 +248,7 @@ Public Class frmmain
             If String.IsNullOrEmpty(txtOutputFolder.Text) Then cmdBrowseOutputFolder_Click(cmdBrowseOutputFolder, EventArgs.Empty)
         Else
             My.Settings.LastOutputFolder = ""
+            txtOutputFolder.Text = ""
         End If
 
         UpdateOutputFolderUI()
