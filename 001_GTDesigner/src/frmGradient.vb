@@ -31,7 +31,7 @@ Public Class frmGradient
             ' Setting Text raises txtPosition_TextChanged, which parses this value and writes it
             ' back to the item.
             txtPosition.Text = item.Position.ToString()
-            If gStops.IsFixed(item) Then
+            If gStops.IsFirstOrLast(item) Then
                 cmdRemoveStop.Enabled = False
                 txtPosition.Enabled = False
             Else
@@ -51,7 +51,7 @@ Public Class frmGradient
         Dim item As UIGradientItem = gStops.SelectedItem
         If item IsNot Nothing Then
             ' Fixed stops keep their position whatever is typed.
-            If gStops.IsFixed(item) Then
+            If gStops.IsFirstOrLast(item) Then
                 Exit Sub
             End If
             Dim p As Single = 0
