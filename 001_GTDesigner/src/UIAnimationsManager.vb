@@ -155,8 +155,8 @@ Partial Public Class UIAnimationsManager
         Dim copyEventItem As GraphicsEventItem = CType(CType(sender, RibbonButton).Tag, GraphicsEventItem)
         Dim o As GraphicsObject = GetFirstObject()
         ' Copying an event onto itself would delete the builders it is about to read. The
-        ' reference check skips it.
-        If o Is Nothing OrElse ReferenceEquals(m_CurrentEvent, copyEventItem) Then Return
+        ' check by event name (as FillEventItems matches) skips it.
+        If o Is Nothing OrElse m_CurrentEvent.ToString = copyEventItem.ToString Then Return
 
         Dim undo As GraphicsEditorUndo = GetEditorUndo()
 
@@ -896,8 +896,7 @@ Partial Public Class UIAnimationsManager
         For Each evt As GraphicsEventItem In m_Composition.GetEventItems
             If evt.EventType = GraphicsEventType.None Then Continue For
             Dim b As RibbonButton = CType(m_CopyTo.Items.Add(evt.ToString), RibbonButton)
-            ' CopyToClick reads the event item back from Tag and compares it by reference with
-            ' m_CurrentEvent.
+            ' CopyToClick reads the event item back from Tag and compares it with m_CurrentEvent.
             b.Tag = evt
             AddHandler b.Click, AddressOf CopyToClick
         Next

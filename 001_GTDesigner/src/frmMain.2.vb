@@ -722,7 +722,7 @@ Partial Public Class frmmain
         GraphicsEditor.AlignLock = cmdAlignLock.Pressed
     End Sub
 
-    Private Sub cmdAnimationReport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdAnimationReport_Click(sender As Object, e As EventArgs) Handles cmdAnimationReport.Click
         Using t As New frmAnimationView()
             t.Fill(m_Instance.Composition)
             t.ShowDialog()
