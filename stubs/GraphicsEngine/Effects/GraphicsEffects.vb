@@ -1,6 +1,7 @@
 ' Stand-in for the graphics engine (GraphicsEngine, GraphicsEngine.GraphicsEffects): object effects (skew,
 ' shadow, reflection, flips), opacity, mask and crop, the preview that renders gallery thumbnails, and the plain
-' GDI+ drawing of the effects (shadow colour at its offset, mirrored reflection, flips and skew; no blur).
+' GDI+ drawing of the effects (shadow colour at its offset, grown by its blur, mirrored reflection, flips and skew, the
+' mask object's box as a clip; no feather).
 Imports System.Drawing.Drawing2D
 Imports GraphicsEngine.GraphicsTypes
 
@@ -183,7 +184,7 @@ Namespace GraphicsEngine
         Inherits GraphicsPropertyObject
 
         Public Sub New()
-            AddProperty("Object", "")
+            AddContentProperty("Object", "")
         End Sub
 
         Public Property [Object] As String
@@ -278,26 +279,76 @@ Namespace GraphicsEngine.GraphicsEffects
             Return l.ToArray()
         End Function
 
-        ''' <summary>Flips and skews the drawing about the centre of r.</summary>
+        ''' <summary>
+        ''' Narrows the clip to r as drawn now. It is worked out in device space, box first: under Mono (libgdiplus) a shaped
+        ''' clip made over an area past about two megapixels (a whole HD layer) shuts out everything.
+        ''' </summary>
+        Public Shared Sub ClipTo(ByVal g As Graphics, ByVal r As RectangleF)
+            Dim t As Matrix = g.Transform
+            Dim pts() As PointF = {r.Location, New PointF(r.Right, r.Y), New PointF(r.Right, r.Bottom), New PointF(r.X, r.Bottom)}
+            t.TransformPoints(pts)
+            g.ResetTransform()
+            Using p As New GraphicsPath, clip As Region = g.Clip
+                p.AddPolygon(pts)
+                clip.Intersect(p.GetBounds())
+                If t.Elements(1) <> 0 OrElse t.Elements(2) <> 0 Then clip.Intersect(p)
+                g.Clip = clip
+            End Using
+            g.Transform = t
+        End Sub
+
+        ''' <summary>Shows the object only where its mask object (by name, beside it) lies.</summary>
+        Public Shared Sub ClipToMask(ByVal g As Graphics, ByVal o As GraphicsObject)
+            If String.IsNullOrEmpty(o.Mask.Object) OrElse o.OwnerComposition Is Nothing Then Exit Sub
+            Dim m As GraphicsObject = Array.Find(o.OwnerComposition.Objects, Function(x) String.Equals(x.Name, o.Mask.Object, StringComparison.OrdinalIgnoreCase))
+            If m IsNot Nothing Then ClipTo(g, m.GetBounds().ToRectangleF())
+        End Sub
+
+        ''' <summary>Skews the drawing about the centre of r (set whole: libgdiplus loses the clip under MultiplyTransform).</summary>
         Public Shared Sub ApplyTransform(ByVal g As Graphics, ByVal o As GraphicsObject, ByVal r As RectangleF)
-            Dim cx As Single = r.X + r.Width / 2, cy As Single = r.Y + r.Height / 2
             For Each e In EffectsOf(o)
-                Dim m As New Matrix()
-                Select Case e.Type
-                    Case GraphicsEffectType.FlipHorizontal
-                        m = New Matrix(-1, 0, 0, 1, 0, 0)
-                    Case GraphicsEffectType.FlipVertical
-                        m = New Matrix(1, 0, 0, -1, 0, 0)
-                    Case GraphicsEffectType.Skew
-                        m = New Matrix(1, CSng(Math.Tan(e.Angle.Y * Math.PI / 180)), CSng(Math.Tan(e.Angle.X * Math.PI / 180)), 1, 0, 0)
-                    Case Else
-                        Continue For
-                End Select
-                g.TranslateTransform(cx, cy)
-                g.MultiplyTransform(m)
-                g.TranslateTransform(-cx, -cy)
-                m.Dispose()
+                If e.Type <> GraphicsEffectType.Skew Then Continue For
+                Dim t As Matrix = g.Transform
+                t.Translate(r.X + r.Width / 2, r.Y + r.Height / 2)
+                t.Shear(CSng(Math.Tan(e.Angle.X * Math.PI / 180)), CSng(Math.Tan(e.Angle.Y * Math.PI / 180)))
+                t.Translate(-(r.X + r.Width / 2), -(r.Y + r.Height / 2))
+                g.Transform = t
             Next
+        End Sub
+
+        ''' <summary>
+        ''' What draw draws over area, as a picture at the drawing's scale, mirrored by flip. Mirroring is done on the pixels:
+        ''' under libgdiplus a mirroring transform loses the clip and nothing shows.
+        ''' </summary>
+        Private Shared Function Picture(ByVal g As Graphics, ByVal area As RectangleF, ByVal flip As RotateFlipType, ByVal draw As Action(Of Graphics)) As Bitmap
+            Dim m() As Single = g.Transform.Elements
+            Dim k As Double = Math.Sqrt(Math.Abs(m(0) * m(3) - m(1) * m(2)))
+            Dim bmp As New Bitmap(Math.Max(1, CInt(Math.Ceiling(area.Width * k))), Math.Max(1, CInt(Math.Ceiling(area.Height * k))), Imaging.PixelFormat.Format32bppArgb)
+            Using pg As Graphics = Graphics.FromImage(bmp)
+                pg.SmoothingMode = g.SmoothingMode
+                pg.TextRenderingHint = g.TextRenderingHint
+                pg.ScaleTransform(bmp.Width / area.Width, bmp.Height / area.Height)
+                pg.TranslateTransform(-area.X, -area.Y)
+                draw(pg)
+            End Using
+            bmp.RotateFlip(flip)
+            Return bmp
+        End Function
+
+        ''' <summary>The object itself (draw), flipped about the centre of r by its flip effects.</summary>
+        Public Shared Sub DrawFlipped(ByVal g As Graphics, ByVal o As GraphicsObject, ByVal r As RectangleF, ByVal draw As Action(Of Graphics))
+            Dim h As Boolean = EffectsOf(o).Any(Function(e) e.Type = GraphicsEffectType.FlipHorizontal)
+            Dim v As Boolean = EffectsOf(o).Any(Function(e) e.Type = GraphicsEffectType.FlipVertical)
+            If Not h AndAlso Not v Then
+                draw(g)
+                Exit Sub
+            End If
+            ' Room for a stroke, which lies half outside the shape.
+            Dim pad As Single = 1 + If(TypeOf o Is StrokeObjectBase, DirectCast(o, StrokeObjectBase).StrokeThickness, 0)
+            Dim area As RectangleF = RectangleF.Inflate(r, pad, pad)
+            Using bmp As Bitmap = Picture(g, area, If(h, If(v, RotateFlipType.RotateNoneFlipXY, RotateFlipType.RotateNoneFlipX), RotateFlipType.RotateNoneFlipY), draw)
+                g.DrawImage(bmp, area)
+            End Using
         End Sub
 
         ''' <summary>Each shadow: the object drawn in the shadow colour at the shadow offset.</summary>
@@ -306,6 +357,12 @@ Namespace GraphicsEngine.GraphicsEffects
                 If e.Type <> GraphicsEffectType.Shadow Then Continue For
                 Dim state = g.Save()
                 g.TranslateTransform(e.Offset.X, e.Offset.Y)
+                ' No blur: the shadow is grown by its blur amount on every side instead (glows show so too).
+                If e.BlurAmount > 0 Then
+                    g.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
+                    g.ScaleTransform((r.Width + 2 * e.BlurAmount) / r.Width, (r.Height + 2 * e.BlurAmount) / r.Height)
+                    g.TranslateTransform(-(r.X + r.Width / 2), -(r.Y + r.Height / 2))
+                End If
                 draw(g, 1, GraphicsRenderer.ToColor(e.Color, 1))
                 g.Restore(state)
             Next
@@ -315,12 +372,10 @@ Namespace GraphicsEngine.GraphicsEffects
         Public Shared Sub DrawReflections(ByVal g As Graphics, ByVal o As GraphicsObject, ByVal r As RectangleF, ByVal draw As Action(Of Graphics, Single, Nullable(Of Color)))
             For Each e In EffectsOf(o)
                 If e.Type <> GraphicsEffectType.Reflection OrElse e.Depth <= 0 Then Continue For
-                Dim state = g.Save()
-                g.TranslateTransform(0, 2 * r.Bottom)
-                g.ScaleTransform(1, -1)
-                g.IntersectClip(New RectangleF(r.X, r.Bottom - r.Height * Math.Min(1, e.Depth), r.Width, r.Height * Math.Min(1, e.Depth)))
-                draw(g, 0.35F, Nothing)
-                g.Restore(state)
+                Dim d As Single = Math.Min(1, e.Depth)
+                Using bmp As Bitmap = Picture(g, r, RotateFlipType.RotateNoneFlipY, Sub(pg) draw(pg, 0.35F, Nothing))
+                    g.DrawImage(bmp, New RectangleF(r.X, r.Bottom, r.Width, r.Height * d), New RectangleF(0, 0, bmp.Width, bmp.Height * d), GraphicsUnit.Pixel)
+                End Using
             Next
         End Sub
     End Class

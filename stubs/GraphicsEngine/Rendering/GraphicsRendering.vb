@@ -1,5 +1,5 @@
 ' Stand-in for the graphics engine (GraphicsEngine): rendering with GDI+. Objects are drawn plainly - each
-' visible object's shape, text, picture or QR pattern in its brush, with its stroke, rotation, opacity, crop and
+' visible object's shape, text, picture or QR pattern in its brush, with its stroke, rotation, opacity, mask, crop and
 ' effects - into the canvas, snapshots, thumbnails and previews. The renderer also counts frames per second.
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Imaging
@@ -59,6 +59,7 @@ Namespace GraphicsEngine
             If r.Width < 1 OrElse r.Height < 1 OrElse a <= 0 Then Exit Sub
             Dim state = g.Save()
             Try
+                GraphicsEffectRenderer.ClipToMask(g, o)
                 Dim rot As Single = o.Transform.Rotate.Z
                 If rot <> 0 Then
                     g.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
@@ -68,11 +69,11 @@ Namespace GraphicsEngine
                 GraphicsEffectRenderer.ApplyTransform(g, o, r)
                 Dim cr As GraphicsRange = o.Crop.Range
                 If cr <> New GraphicsRange(0, 1, 0, 1) Then
-                    g.IntersectClip(New RectangleF(r.X + r.Width * cr.X0, r.Y + r.Height * cr.Y0, r.Width * (cr.X1 - cr.X0), r.Height * (cr.Y1 - cr.Y0)))
+                    GraphicsEffectRenderer.ClipTo(g, New RectangleF(r.X + r.Width * cr.X0, r.Y + r.Height * cr.Y0, r.Width * (cr.X1 - cr.X0), r.Height * (cr.Y1 - cr.Y0)))
                 End If
-                Dim draw As Action(Of Graphics, Single, Nullable(Of Color)) = Sub(gg, aa, tint) DrawContent(gg, o, r, a * aa, tint)
+                Dim draw As Action(Of Graphics, Single, Nullable(Of Color)) = Sub(gg, aa, tint) GraphicsEffectRenderer.DrawFlipped(gg, o, r, Sub(fg) DrawContent(fg, o, r, a * aa, tint))
                 GraphicsEffectRenderer.DrawShadows(g, o, r, draw)
-                DrawContent(g, o, r, a, Nothing)
+                draw(g, 1, Nothing)
                 GraphicsEffectRenderer.DrawReflections(g, o, r, draw)
             Catch ex As Exception
                 GraphicsLogging.WriteError(ex, "Render " & o.Name)
@@ -86,7 +87,7 @@ Namespace GraphicsEngine
             If TypeOf o Is LayerObject Then
                 If tint.HasValue Then Exit Sub
                 Dim state = g.Save()
-                g.IntersectClip(r)
+                GraphicsEffectRenderer.ClipTo(g, r)
                 g.TranslateTransform(r.X, r.Y)
                 RenderComposition(g, DirectCast(o, LayerObject).Composition, alpha)
                 g.Restore(state)
@@ -285,7 +286,7 @@ Namespace GraphicsEngine
                     d = New RectangleF(r.X + (r.Width - img.Width * k) / 2, r.Y + (r.Height - img.Height * k) / 2, img.Width * k, img.Height * k)
             End Select
             Dim state = g.Save()
-            g.IntersectClip(r)
+            GraphicsEffectRenderer.ClipTo(g, r)
             Using ia As ImageAttributes = AlphaAttributes(alpha)
                 g.DrawImage(img, New PointF() {d.Location, New PointF(d.Right, d.Y), New PointF(d.X, d.Bottom)}, New RectangleF(0, 0, img.Width, img.Height), GraphicsUnit.Pixel, ia)
             End Using
