@@ -41,7 +41,7 @@ Public Class frmBitmap
 
         ThemeManager.SetupForm(Me)
 
-        m_BasePath = My.Application.Info.DirectoryPath + "\textures"
+        m_BasePath = Path.Combine(My.Application.Info.DirectoryPath, "textures")
 
         ' The image list and folder list are shared and built once per process, so folders or
         ' files added later are not shown until restart.
@@ -133,7 +133,7 @@ Public Class frmBitmap
 
         Dim szCategory As String = lstCategories.SelectedItem
 
-        Dim szDir As String = m_BasePath + "\" + szCategory
+        Dim szDir As String = Path.Combine(m_BasePath, szCategory)
 
         lstTextures.BeginUpdate()
 

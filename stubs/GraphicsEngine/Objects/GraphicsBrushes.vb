@@ -297,7 +297,7 @@ Namespace GraphicsEngine
         End Sub
 
         Private Sub AddStrokeProperties()
-            AddProperty("StrokeBrush", New GraphicsBrush(GraphicsBrushType.None, ColorF.Black))
+            AddProperty("StrokeBrush", New GraphicsBrush(GraphicsBrushType.Color, ColorF.Black))
             AddProperty("StrokeThickness", 0.0F)
             AddProperty("StrokeStyle", New GraphicsStrokeStyle())
         End Sub

@@ -97,7 +97,8 @@ Namespace D2DEngine
             If src Is Nothing Then Throw New ArgumentNullException(NameOf(src))
             Using g As Graphics = Graphics.FromImage(dst)
                 g.CompositingMode = Drawing2D.CompositingMode.SourceCopy
-                g.DrawImageUnscaled(src.Bitmap, at)
+                ' Drawn into a rectangle: Mono's DrawImageUnscaled with SourceCopy clears the rest of dst.
+                g.DrawImage(src.Bitmap, New Rectangle(at, src.Bitmap.Size), 0, 0, src.Bitmap.Width, src.Bitmap.Height, GraphicsUnit.Pixel)
             End Using
         End Sub
     End Class
