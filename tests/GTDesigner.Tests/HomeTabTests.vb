@@ -15,27 +15,27 @@ Public Class HomeTabTests
 
     <Fact>
     Public Sub TextFormattingLandsOnTheSelectedText()
-        GTHarness.Run(AddressOf TextJob)
+        OnUI(AddressOf TextJob)
     End Sub
 
     <Fact>
     Public Sub FillTakesColoursGradientAndPicture()
-        GTHarness.Run(AddressOf FillJob)
+        OnUI(AddressOf FillJob)
     End Sub
 
     <Fact>
     Public Sub StrokeTakesColourThicknessDashAndCorners()
-        GTHarness.Run(AddressOf StrokeJob)
+        OnUI(AddressOf StrokeJob)
     End Sub
 
     <Fact>
     Public Sub ArrangeOrdersAlignsDocksAndGroups()
-        GTHarness.Run(AddressOf ArrangeJob)
+        OnUI(AddressOf ArrangeJob)
     End Sub
 
     <Fact>
     Public Sub RightClickMenuEditsBrushesAndArranges()
-        GTHarness.Run(AddressOf MenuJob)
+        OnUI(AddressOf MenuJob)
     End Sub
 
     Private Shared Sub TextJob()
@@ -231,6 +231,17 @@ Public Class HomeTabTests
     End Sub
 
 #Region "Helpers"
+    ' Runs a job on the window's thread and leaves a blank document for the next test.
+    Private Shared Sub OnUI(job As Action)
+        GTHarness.Run(Sub()
+                          Try
+                              job()
+                          Finally
+                              NewDocument()
+                          End Try
+                      End Sub)
+    End Sub
+
     Private Shared Function Inst() As GraphicsInstance
         Return DirectCast(GTHarness.FormField("m_Instance"), GraphicsInstance)
     End Function
