@@ -1,5 +1,3 @@
-Imports System.Drawing
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' A grid of colour swatches filled row by row. A click by the user selects a swatch and raises

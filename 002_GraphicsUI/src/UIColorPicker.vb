@@ -1,5 +1,3 @@
-Imports System.Drawing
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' A compact colour swatch. A click opens frmColorDialog; each colour applied there (Apply or OK)

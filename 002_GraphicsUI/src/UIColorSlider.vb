@@ -1,5 +1,3 @@
-Imports System.Drawing
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' A labelled horizontal slider from 0 to Maximum. Only a drag or click by the user raises
