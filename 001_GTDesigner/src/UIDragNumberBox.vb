@@ -2,12 +2,12 @@ Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Public Class UIDragNumberBox
 
-    <DllImport("user32.dll")> _
     Public Shared Function HideCaret(ByVal hWnd As IntPtr) As Boolean
+        Return User32.HideCaret(hWnd)
     End Function
 
-    <DllImport("user32.dll")> _
     Public Shared Function ShowCaret(ByVal hWnd As IntPtr) As Boolean
+        Return User32.ShowCaret(hWnd)
     End Function
 
     Private m_Dragging As Boolean
