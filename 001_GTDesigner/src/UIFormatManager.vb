@@ -557,6 +557,8 @@ Public Class UIFormatManager
                         obj.Location = v
                         obj.Anchor = m
                     End Using
+                    ' The location boxes show the re-expressed location.
+                    OnObjectsEdited()
                 End If
             End If
         End If
