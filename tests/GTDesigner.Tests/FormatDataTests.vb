@@ -30,12 +30,14 @@ Public Class FormatDataTests
                               test()
                           Finally
                               Raise(Frm, "CreateNew", New Object() {Nothing})
+                              ' Drawn now, not while the test host shuts down after the last test.
+                              Application.DoEvents()
                           End Try
                       End Sub)
     End Sub
 
-    Private Shared Sub Canvas(what As String, x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left)
-        Raise(Frm.pctPreview, what, New MouseEventArgs(button, 1, x, y, 0))
+    Private Shared Sub Canvas(what As String, x As Integer, y As Integer)
+        Raise(Frm.pctPreview, what, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
 
     ''' <summary>Picks the tool and drags out an object on the canvas; gives the new object.</summary>
@@ -302,6 +304,34 @@ Public Class FormatDataTests
                           Assert.True(Frm.tData.Enabled)
                           Assert.False(Frm.chkDataHidden.Checked)
                           Assert.True(Frm.chkDataNoEvents.Checked AndAlso Frm.chkDataVisible.Checked)
+                      End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A typed edit is one undo step however many keystrokes it takes, text that is no number
+    ''' leaves the object alone, Ctrl+Z shows the undone value in the boxes, and a layer gets no
+    ''' rotation, geometry or bounding groups.
+    ''' </summary>
+    <Fact>
+    Public Sub TypedEditIsOneUndoStepAndLayersHideObjectGroups()
+        OnNewDocument(Sub()
+                          Dim r = Draw(Frm.toolRectangle)
+                          Dim x = r.Location.X
+                          Dim steps = Inst().Composition.Undo.GetItems().Length
+                          Dim txt = DirectCast(Frm.txtLocationX.Control, UIDragNumberBox).txtValue
+                          Raise(txt, "OnDoubleClick", EventArgs.Empty)
+                          For Each typed In {"1", "12", "12x", "120"}
+                              txt.Text = typed
+                          Next
+                          Assert.Equal(120, r.Location.X)
+                          Assert.Equal(steps + 1, Inst().Composition.Undo.GetItems().Length)
+                          Raise(Frm, "OnKeyPress", New KeyPressEventArgs(ChrW(26)))
+                          Assert.Equal(x, r.Location.X)
+                          Assert.Equal(x, Shown(Frm.txtLocationX))
+
+                          ClickList(0)
+                          Assert.True(Frm.rFormat.Enabled)
+                          Assert.False(Frm.gRotate.Visible OrElse Frm.gGeometry.Visible OrElse Frm.gBounding.Visible)
                       End Sub)
     End Sub
 
