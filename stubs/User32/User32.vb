@@ -6,7 +6,7 @@ Class User32
     Private Shared ReadOnly m_CaretVisible As MethodInfo = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("CaretVisible", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic)
 
     ''' <summary>
-    ''' Hides the caret of the window. False when there is no window or no caret back end.
+    ''' Hides the caret of the window. False when there is no such window or no caret back end.
     ''' </summary>
     Public Shared Function HideCaret(hWnd As IntPtr) As Boolean
         Return SetCaretVisible(hWnd, False)
@@ -16,9 +16,14 @@ Class User32
         Return SetCaretVisible(hWnd, True)
     End Function
 
+    ''' <summary>
+    ''' Mono's text box shows its caret again after raising GotFocus, where callers hide it, so the
+    ''' change is made once the window's pending messages are handled.
+    ''' </summary>
     Private Shared Function SetCaretVisible(hWnd As IntPtr, visible As Boolean) As Boolean
-        If m_CaretVisible Is Nothing OrElse hWnd = IntPtr.Zero Then Return False
-        m_CaretVisible.Invoke(Nothing, New Object() {hWnd, visible})
+        Dim c As Control = Control.FromHandle(hWnd)
+        If m_CaretVisible Is Nothing OrElse c Is Nothing Then Return False
+        c.BeginInvoke(Sub() m_CaretVisible.Invoke(Nothing, New Object() {hWnd, visible}))
         Return True
     End Function
 End Class
