@@ -22,7 +22,7 @@ Partial Public Class frmmain
 
 #Region "宝图操作"
 
-    Private Sub cmdResize_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdResize_Click(sender As System.Object, e As System.EventArgs) Handles cmdResize.Click
         ' 调整大小
         Dim format As GraphicsFormat
         Try
@@ -48,6 +48,7 @@ Partial Public Class frmmain
                         ' overwrite the original file.
                         m_Filename = Nothing
                         UpdateInstance(GTMain.Factory.CreateInstance(dv))
+                        UpdateTitle()
                     End If
                 End Using
             End If
