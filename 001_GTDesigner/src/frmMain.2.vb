@@ -469,8 +469,6 @@ Partial Public Class frmmain
         AddRecent(szFilename)
     End Sub
     Private Sub AddRecent(szFilename As String)
-        ' The path is stored and shown in lower case.
-        szFilename = szFilename.ToLower()
         Dim w As New GraphicsSettings
         w.AddRecent(szFilename)
         w.Save()
