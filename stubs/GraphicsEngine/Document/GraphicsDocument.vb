@@ -1,6 +1,6 @@
 ' Stand-in for the graphics engine (GraphicsEngine): documents and their files (.gtxml is the XML, .gtzip a zip of
-' that XML plus a thumbnail), the document formats with their sizes, degree/radian helpers and the PSD import
-' (ImageMagick's convert flattens the PSD into one picture on one layer).
+' that XML, a thumbnail and the pictures it uses), the document formats with their sizes, degree/radian helpers and
+' the PSD import (its size from the header, its composite picture from ImageMagick's convert, on one layer).
 Imports System.Xml
 Imports System.IO.Compression
 Imports System.Drawing.Imaging
@@ -129,6 +129,16 @@ Namespace GraphicsEngine
                         Using s = entry.Open()
                             xml.Load(s)
                         End Using
+                        ' A picture no longer at its saved path is taken from the copy in the zip.
+                        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "gtzip-" & Guid.NewGuid().ToString("N"))
+                        For Each src As XmlNode In xml.SelectNodes("//Source")
+                            If src.InnerText = "" OrElse IO.File.Exists(src.InnerText) Then Continue For
+                            Dim res = zip.GetEntry("resources/" & IO.Path.GetFileName(src.InnerText))
+                            If res Is Nothing Then Continue For
+                            IO.Directory.CreateDirectory(dir)
+                            src.InnerText = IO.Path.Combine(dir, res.Name)
+                            If Not IO.File.Exists(src.InnerText) Then res.ExtractToFile(src.InnerText)
+                        Next
                     End Using
                 Else
                     xml.Load(fs)
@@ -180,10 +190,11 @@ Namespace GraphicsEngine
                         End Using
                     End If
                     If IncludeResources Then
+                        ' A zip being written cannot be searched, so the names stored are kept aside.
+                        Dim stored As New HashSet(Of String)
                         For Each src As XmlNode In Xml.SelectNodes("//Source")
-                            If src.InnerText <> "" AndAlso IO.File.Exists(src.InnerText) AndAlso zip.GetEntry("resources/" & IO.Path.GetFileName(src.InnerText)) Is Nothing Then
-                                zip.CreateEntryFromFile(src.InnerText, "resources/" & IO.Path.GetFileName(src.InnerText))
-                            End If
+                            Dim name As String = "resources/" & IO.Path.GetFileName(src.InnerText)
+                            If src.InnerText <> "" AndAlso IO.File.Exists(src.InnerText) AndAlso stored.Add(name) Then zip.CreateEntryFromFile(src.InnerText, name)
                         Next
                     End If
                 End Using
@@ -191,10 +202,17 @@ Namespace GraphicsEngine
         End Sub
     End Class
 
-    ''' <summary>Turns a Photoshop file into a graphics document: its flattened picture on one layer.</summary>
+    ''' <summary>Turns a Photoshop file into a graphics document: its composite picture on one layer.</summary>
     Public NotInheritable Class PSDImport
         ''' <summary>Converts psdPath and gives the path of the .gtxml file written beside a PNG of it.</summary>
         Public Shared Function Import(ByVal psdPath As String) As String
+            ' The header: "8BPS", version, 6 reserved bytes, channels, then height and width (big-endian).
+            Dim head(21) As Byte
+            Using fs As New IO.FileStream(psdPath, IO.FileMode.Open, IO.FileAccess.Read)
+                If fs.Read(head, 0, 22) < 22 OrElse Text.Encoding.ASCII.GetString(head, 0, 4) <> "8BPS" Then Throw New GraphicsException("Not a Photoshop file: " & psdPath)
+            End Using
+            Dim h As Integer = CInt(head(14)) << 24 Or CInt(head(15)) << 16 Or CInt(head(16)) << 8 Or head(17)
+            Dim w As Integer = CInt(head(18)) << 24 Or CInt(head(19)) << 16 Or CInt(head(20)) << 8 Or head(21)
             Dim baseName As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetFileNameWithoutExtension(psdPath) & "-" & Guid.NewGuid().ToString("N").Substring(0, 8))
             Dim png As String = baseName & ".png"
             Dim psi As New ProcessStartInfo("convert", """" & psdPath & "[0]"" """ & png & """")
@@ -208,13 +226,6 @@ Namespace GraphicsEngine
                 Throw New GraphicsException("PSD import needs ImageMagick (convert): " & ex.Message, ex)
             End Try
             If Not IO.File.Exists(png) Then Throw New GraphicsException("Could not read " & psdPath)
-            Dim w, h As Integer
-            Using fs As New IO.FileStream(png, IO.FileMode.Open, IO.FileAccess.Read)
-                Using img As Image = Image.FromStream(fs)
-                    w = img.Width
-                    h = img.Height
-                End Using
-            End Using
             Using comp As New GraphicsComposition(Nothing, New GraphicsDocument(w, h))
                 Dim layer = DirectCast(comp.Objects(0), LayerObject)
                 Dim pic As New ImageObject(layer.Composition)

@@ -287,7 +287,8 @@ Namespace GraphicsEngine
             Dim state = g.Save()
             g.IntersectClip(r)
             Using ia As ImageAttributes = AlphaAttributes(alpha)
-                g.DrawImage(img, New PointF() {d.Location, New PointF(d.Right, d.Y), New PointF(d.X, d.Bottom)}, New RectangleF(0, 0, img.Width, img.Height), GraphicsUnit.Pixel, ia)
+                ' The rectangle form: Mono's GDI+ draws nothing for the three-point form under a scale (thumbnails).
+                g.DrawImage(img, Rectangle.Round(d), 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, ia)
             End Using
             g.Restore(state)
         End Sub
