@@ -62,7 +62,22 @@ Public Module GTHarness
             m_Error = ex
         End Try
         m_Ready.Set()
-        If m_Error Is Nothing Then Application.Run()
+        If m_Error Is Nothing Then
+            AddHandler AppDomain.CurrentDomain.DomainUnload, AddressOf StopWindow
+            Application.Run()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Ends the window's message loop before the test domain unloads, so a paint still running then
+    ''' doesn't fail the runner.
+    ''' </summary>
+    Private Sub StopWindow(sender As Object, e As EventArgs)
+        Try
+            m_Form.BeginInvoke(New Action(AddressOf Application.ExitThread))
+            m_Thread.Join(5000)
+        Catch
+        End Try
     End Sub
 
     Private Sub SetShared(name As String, value As Object)
