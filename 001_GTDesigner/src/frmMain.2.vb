@@ -638,7 +638,7 @@ Partial Public Class frmmain
         ' The help path includes the application's major version number.
         GTMain.BrowseURL("https://help.example/graphics/" + My.Application.Info.Version.Major.ToString() + "/")
     End Sub
-    Private Sub cmdSafeAreas_PressedChanged(sender As Object, e As EventArgs)
+    Private Sub cmdSafeAreas_PressedChanged(sender As Object, e As EventArgs) Handles cmdSafeAreas.PressedChanged
         If m_Instance IsNot Nothing Then
             m_Instance.SafeAreasVisible = cmdSafeAreas.Pressed
             m_Instance.Invalidate()
@@ -659,7 +659,7 @@ Partial Public Class frmmain
     ''' <summary>
     ''' Ignored while ResizePreview is setting the value itself.
     ''' </summary>
-    Private Sub ContentHScroll_Scroll(sender As Object, e As EventArgs)
+    Private Sub ContentHScroll_Scroll(sender As Object, e As EventArgs) Handles ContentHScroll.Scroll
         If IsUpdating() = False Then
             Dim d As Single
             d = PanFromScroll(ContentHScroll.Value, False)
@@ -670,7 +670,7 @@ Partial Public Class frmmain
     ''' <summary>
     ''' Ignored while ResizePreview is setting the value itself.
     ''' </summary>
-    Private Sub ContentVScroll_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub ContentVScroll_ValueChanged(sender As Object, e As EventArgs) Handles ContentVScroll.ValueChanged
         If IsUpdating() = False Then
             Dim d As Single
             d = PanFromScroll(ContentVScroll.Value, True)
@@ -678,7 +678,7 @@ Partial Public Class frmmain
             ResizePreview()
         End If
     End Sub
-    Private Sub cmdFitWindow_Click(sender As Object, e As EventArgs)
+    Private Sub cmdFitWindow_Click(sender As Object, e As EventArgs) Handles cmdFitWindow.Click
         FitToWindow()
     End Sub
     Private Sub FitToWindow()
@@ -717,7 +717,7 @@ Partial Public Class frmmain
 
     End Sub
 
-    Private Sub cmdAlignLock_PressedChanged(sender As Object, e As EventArgs)
+    Private Sub cmdAlignLock_PressedChanged(sender As Object, e As EventArgs) Handles cmdAlignLock.PressedChanged
         ' Set on the type, so it applies to every editor.
         GraphicsEditor.AlignLock = cmdAlignLock.Pressed
     End Sub
