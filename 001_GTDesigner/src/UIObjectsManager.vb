@@ -792,13 +792,13 @@ Public Class UIObjectsManager
         Try
             Dim c = e.TheObject.OwnerComposition.GetRootComposition()
             Dim old = e.TheObject.Name
-            ' The object is renamed before references and undo are updated. If a later step
-            ' throws, the error is shown and the new name stays.
-            e.TheObject.Name = e.NewName
-            c.UpdateReferences(old, e.NewName)
+            ' The undo step records the object before it is renamed and its references are
+            ' updated. A step that throws shows the error.
             Dim u = GetEditorUndo()
             u.Begin("NameChange")
             u.Add(e.TheObject, GraphicsEditorChangeType.Property)
+            e.TheObject.Name = e.NewName
+            c.UpdateReferences(old, e.NewName)
             u.Commit(False)
         Catch ex As Exception
             UIHelper.ShowError(ex, "NameChange")
