@@ -95,9 +95,11 @@ Namespace GraphicsEngine
         Private m_Moved As Boolean
         Private m_DragStart As GraphicsVector2
         Private m_DragLast As GraphicsVector2
+        Private m_DragExtent As GraphicsRectangleF
+        Private Const SNAP As Single = 8
         Private m_Creating As GraphicsObject
 
-        ''' <summary>Shared by every editor; when set, dragged objects keep to one axis.</summary>
+        ''' <summary>Shared by every editor; when set, dragged objects snap to the edges and centres of the composition and the other objects.</summary>
         Public Shared Property AlignLock As Boolean
 
         ''' <summary>The type (tool name) the next mouse-down creates; "" selects and moves.</summary>
@@ -142,14 +144,17 @@ Namespace GraphicsEngine
 
         Public Sub SelectObject(ByVal o As GraphicsObject)
             If o IsNot Nothing AndAlso Not m_Selected.Contains(o) Then m_Selected.Add(o)
+            m_Composition.OnObjectChanged(o)
         End Sub
 
         Public Sub UnselectObject(ByVal o As GraphicsObject)
             m_Selected.Remove(o)
+            m_Composition.OnObjectChanged(o)
         End Sub
 
         Public Sub UnselectAll(ByVal except As Object)
             m_Selected.RemoveAll(Function(o) o IsNot except)
+            m_Composition.OnObjectChanged(Nothing)
         End Sub
 
         Public Function IsSelected(ByVal o As GraphicsObject) As Boolean
@@ -216,6 +221,7 @@ Namespace GraphicsEngine
                 m_Dragging = True
                 m_DragStart = v
                 m_DragLast = v
+                m_DragExtent = GraphicsObject.GetExtent(SelectedObjects, True)
             End If
             Return True
         End Function
@@ -232,9 +238,10 @@ Namespace GraphicsEngine
             End If
             If Not m_Dragging Then Return False
             Dim target As GraphicsVector2 = v
-            If shift OrElse AlignLock Then
+            If shift Then
                 If Math.Abs(v.X - m_DragStart.X) >= Math.Abs(v.Y - m_DragStart.Y) Then target.Y = m_DragStart.Y Else target.X = m_DragStart.X
             End If
+            If AlignLock Then target = SnapTarget(target)
             Dim dx As Single = target.X - m_DragLast.X
             Dim dy As Single = target.Y - m_DragLast.Y
             If dx = 0 AndAlso dy = 0 Then Return True
@@ -281,6 +288,36 @@ Namespace GraphicsEngine
             Next
             If UI IsNot Nothing Then UI.RaiseObjectsEdited()
         End Sub
+
+        ''' <summary>Moves target so that the dragged selection's edge or centre meets a near guide, on each axis.</summary>
+        Private Function SnapTarget(ByVal target As GraphicsVector2) As GraphicsVector2
+            Dim s As GraphicsSize = m_Composition.Size
+            Dim gx As New List(Of Single) From {0, s.Width / 2.0F, s.Width}
+            Dim gy As New List(Of Single) From {0, s.Height / 2.0F, s.Height}
+            For Each o In m_Composition.Objects
+                If IsSelected(o) OrElse Not o.Visible Then Continue For
+                Dim b = o.GetBounds()
+                gx.AddRange({b.X, b.X + b.Width / 2, b.Right})
+                gy.AddRange({b.Y, b.Y + b.Height / 2, b.Bottom})
+            Next
+            Dim e = m_DragExtent
+            target.X += SnapOffset({e.X, e.X + e.Width / 2, e.Right}, target.X - m_DragStart.X, gx)
+            target.Y += SnapOffset({e.Y, e.Y + e.Height / 2, e.Bottom}, target.Y - m_DragStart.Y, gy)
+            Return target
+        End Function
+
+        Private Shared Function SnapOffset(ByVal edges() As Single, ByVal moved As Single, ByVal guides As List(Of Single)) As Single
+            Dim best As Single = SNAP + 1, offset As Single = 0
+            For Each e In edges
+                For Each g In guides
+                    If Math.Abs(g - e - moved) < best Then
+                        best = Math.Abs(g - e - moved)
+                        offset = g - e - moved
+                    End If
+                Next
+            Next
+            Return If(best <= SNAP, offset, 0)
+        End Function
 
         ''' <summary>A new object of a tool or type name at v, sized to suit its kind.</summary>
         Private Function NewObject(ByVal typeName As String, ByVal v As GraphicsVector2) As GraphicsObject
@@ -386,7 +423,7 @@ Namespace GraphicsEngine
             DeleteSelection()
         End Sub
 
-        ''' <summary>Adds the copied objects on top and selects them; copied layers go to the root composition.</summary>
+        ''' <summary>Adds the copied objects on top and selects them (then reports the change); copied layers go to the root composition.</summary>
         Public Sub Paste()
             If String.IsNullOrEmpty(s_Clipboard) Then Exit Sub
             Dim doc As New XmlDocument
@@ -409,10 +446,11 @@ Namespace GraphicsEngine
             For Each o In objs
                 target.Editor.SelectObject(o)
             Next
+            If UI IsNot Nothing Then UI.RaiseObjectsChanged()
         End Sub
 #End Region
 
-        ''' <summary>Adds an image object (sized to its picture) and selects it.</summary>
+        ''' <summary>Adds an image object (sized to its picture), selects it and reports the change.</summary>
         Public Sub AddImageObject(ByVal io As ImageObject)
             Dim img As Image = io.Bitmap.GetImage()
             If img IsNot Nothing Then io.Dimensions = New GraphicsVector(img.Width, img.Height, 0)
@@ -423,6 +461,7 @@ Namespace GraphicsEngine
             u.Commit(False)
             UnselectAll(Nothing)
             SelectObject(io)
+            If UI IsNot Nothing Then UI.RaiseObjectsChanged()
         End Sub
 
         Public Sub ClearPendingObject()

@@ -1,7 +1,7 @@
 ' Stand-in for the graphics engine (GraphicsEngine): factory, device, bitmap cache, windows, render target and
 ' the instance that shows a document. The instance draws its composition with GDI+ onto the window's control:
 ' the document fitted into the largest 16:9 box of the control, zoomed and panned, over a grid, with the safe
-' areas on top when asked.
+' areas (when asked) and the selection on top.
 Imports System.Drawing.Imaging
 
 Namespace GraphicsEngine
@@ -300,6 +300,16 @@ Namespace GraphicsEngine
                     g.DrawRectangle(p, s.Width * 0.1F, s.Height * 0.1F, s.Width * 0.8F, s.Height * 0.8F)
                 End Using
             End If
+            ' The objects selected in the layers, each in a dashed box.
+            Using p As New Pen(Color.DeepSkyBlue, 3) With {.DashStyle = Drawing2D.DashStyle.Dash}
+                For Each l In m_Composition.Objects.OfType(Of LayerObject)()
+                    Dim lb = l.GetBounds()
+                    For Each o In l.Composition.Editor.SelectedObjects
+                        Dim b = o.GetBounds()
+                        g.DrawRectangle(p, lb.X + b.X, lb.Y + b.Y, b.Width, b.Height)
+                    Next
+                Next
+            End Using
         End Sub
 
         ''' <summary>Writes the document (transparent where nothing is drawn) as a PNG file.</summary>
