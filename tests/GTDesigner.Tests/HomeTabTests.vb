@@ -147,7 +147,7 @@ Public Class HomeTabTests
         PickColor(Member(Of RibbonColorPickerItem)(stroke, "m_ColorPicker"), Color.Yellow)
         f.cboStrokeThickness.Text = "12"
         Assert.Equal(Color.Yellow.ToArgb(), Argb(r.StrokeBrush.Color))
-        Assert.Equal(Color.Yellow.ToArgb(), Canvas().GetPixel(200, 350).ToArgb())
+        Assert.Equal(Color.Yellow.ToArgb(), Canvas().GetPixel(204, 350).ToArgb())
         Pick(f.cboStrokeStyle, "虚线")
         Pick(f.cboStrokeCorners, "方形")
         Assert.Equal(New Object() {12.0F, GraphicsDashStyle.Dash, GraphicsCornerStyle.Square}, New Object() {r.StrokeThickness, r.StrokeStyle.DashStyle, r.CornerStyle})
