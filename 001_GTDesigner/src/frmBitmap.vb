@@ -79,7 +79,7 @@ Public Class frmBitmap
             lstCategories.Items.Add(Path.GetFileName(tPath))
 
             ' Selects the folder that holds the current source path.
-            If txtSource.Text.StartsWith(tPath) Then
+            If txtSource.Text.StartsWith(tPath & Path.DirectorySeparatorChar) Then
                 lstCategories.SelectedIndex = lstCategories.Items.Count - 1
             End If
 
@@ -141,9 +141,9 @@ Public Class frmBitmap
 
         For Each tKey As String In m_TextureList.Images.Keys
 
-            ' Keys are full file paths, so this prefix match picks the images under the selected
+            ' Keys are full file paths, so this prefix match picks the images in the selected
             ' folder.
-            If tKey.StartsWith(szDir) Then
+            If tKey.StartsWith(szDir & Path.DirectorySeparatorChar) Then
 
                 Dim tItem As ListViewItem = lstTextures.Items.Add(Path.GetFileNameWithoutExtension(tKey))
 

@@ -337,7 +337,7 @@ Partial Public Class frmmain
     Private Sub SetupStylesTab()
         m_Styles = New UIStylesManager(GTMain.Factory, tStyles, mnuStyleSets, galStyles)
     End Sub
-    Private Sub toolRectangle_Click(sender As Object, e As EventArgs) Handles toolRectangle.Click, toolImage.Click, toolEllipse.Click, toolText3D.Click, toolTicker.Click, toolText.Click, toolCursor.Click, toolTriangle.Click, toolRightTriangle.Click
+    Private Sub toolRectangle_Click(sender As Object, e As EventArgs) Handles toolRectangle.Click, toolImage.Click, toolEllipse.Click, toolText3D.Click, toolTicker.Click, toolText.Click, toolCursor.Click, toolTriangle.Click, toolRightTriangle.Click, toolQRCode.Click
         Dim l As LayerObject
         Dim control As ToolStripButton
         Try

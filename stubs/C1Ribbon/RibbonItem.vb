@@ -278,7 +278,7 @@ Namespace C1.Win.C1Ribbon
 
         ''' <summary>Shows items in a drop-down under a control.</summary>
         Friend Shared Sub ShowMenu(ByRef popup As ContextMenuStrip, items As IEnumerable, anchor As Control)
-            If popup Is Nothing Then popup = New ContextMenuStrip()
+            If popup Is Nothing Then popup = New RibbonDropDown()
             popup.Items.Clear()
             AddMenuItems(popup.Items, items)
             popup.Show(anchor, New Point(0, anchor.Height))
@@ -291,6 +291,16 @@ Namespace C1.Win.C1Ribbon
             Loop
             If c IsNot Nothing Then DirectCast(c, ToolStripDropDown).Close()
         End Sub
+    End Class
+
+    ''' <summary>A drop-down whose hosted controls get the keys typed into them, Enter included.</summary>
+    Friend Class RibbonDropDown
+        Inherits ContextMenuStrip
+
+        Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+            If Items.OfType(Of ToolStripControlHost)().Any(Function(h) h.Control.ContainsFocus) Then Return False
+            Return MyBase.ProcessDialogKey(keyData)
+        End Function
     End Class
 
     ''' <summary>Items of one owner; adding sets the owner, and every change tells the owner to show them again.</summary>

@@ -164,7 +164,8 @@ Public Class CanvasTests
 
     ''' <summary>
     ''' Each creation tool draws its object where dragged, in the selected layer, lists it selected
-    ''' and gives the cursor back; the image tool inserts the picture chosen in the file dialog.
+    ''' and gives the cursor back; a QR code's typed text saves and opens again; the image tool
+    ''' inserts the picture chosen in the file dialog.
     ''' </summary>
     <Fact>
     Public Sub CreationToolsDrawWhereDraggedAndImageToolInsertsPicture()
@@ -175,8 +176,8 @@ Public Class CanvasTests
         GTHarness.Run(
             Sub()
                 NewDocument()
-                Dim tools = {frm.toolText, frm.toolRectangle, frm.toolEllipse, frm.toolTriangle, frm.toolRightTriangle, frm.toolText3D, frm.toolTicker}
-                Dim types = {GetType(TextObject), GetType(RectangleObject), GetType(EllipseObject), GetType(TriangleObject), GetType(RightTriangleObject), GetType(Text3DObject), GetType(TickerObject)}
+                Dim tools = {frm.toolText, frm.toolRectangle, frm.toolEllipse, frm.toolTriangle, frm.toolRightTriangle, frm.toolText3D, frm.toolTicker, frm.toolQRCode}
+                Dim types = {GetType(TextObject), GetType(RectangleObject), GetType(EllipseObject), GetType(TriangleObject), GetType(RightTriangleObject), GetType(Text3DObject), GetType(TickerObject), GetType(QRObject)}
                 For i = 0 To tools.Length - 1
                     Dim o = Draw(tools(i), 100 + i * 200, 100 + i * 100, 250 + i * 200, 180 + i * 100)
                     Assert.IsType(types(i), o)
@@ -185,17 +186,27 @@ Public Class CanvasTests
                     Assert.Equal({o}, frm.oObjects.SelectedObjects)
                     Assert.True(frm.toolCursor.Checked AndAlso Not tools(i).Checked)
                 Next
-                Assert.Equal(30 * 8, frm.oObjects.Height)
-                ' A double-click on the 3D text opens its text for editing.
+                Assert.Equal(30 * 9, frm.oObjects.Height)
+                ' A double-click on the 3D text opens its text for editing; so does one on the QR code.
                 Mouse(frm.pctPreview, "OnMouseDoubleClick", Pt(1175, 640), clicks:=2)
                 Dim input = Application.OpenForms.OfType(Of frmTextInput).Single()
                 Assert.IsType(Of Text3DObject)(input.EditObject)
-                input.Close()
+                Mouse(frm.pctPreview, "OnMouseDoubleClick", Pt(1575, 840), clicks:=2)
+                input = Application.OpenForms.OfType(Of frmTextInput).Single()
+                input.txtText.Text = "https://example.org/qr"
+                input.cmdOK.PerformClick()
 
                 Answering("Open", Sub() frm.toolImage.PerformClick(), pic)
                 Dim img = Assert.IsType(Of ImageObject)(Layer().Objects.Last())
                 Assert.Equal(New GraphicsVector(40, 30, 0), img.Dimensions)
                 Assert.Equal({img}, frm.oObjects.SelectedObjects)
+
+                Dim doc = IO.Path.Combine(IO.Path.GetTempPath(), "gt-canvas-test.gtxml")
+                GetType(frmmain).GetMethod("SaveDocument", NP, Nothing, {GetType(String)}, Nothing).Invoke(frm, {doc})
+                NewDocument()
+                GetType(frmmain).GetMethod("OpenDocument", NP).Invoke(frm, {doc})
+                Assert.Equal("https://example.org/qr", Layer().Objects.OfType(Of QRObject).Single().Text)
+                IO.File.Delete(doc)
             End Sub)
         IO.File.Delete(pic)
     End Sub

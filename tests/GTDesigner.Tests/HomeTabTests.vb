@@ -15,12 +15,57 @@ Public Class HomeTabTests
 
     <Fact>
     Public Sub TextFormattingLandsOnTheSelectedText()
+        ' The line height is typed into its drop-down first, Enter going through the message loop between the two runs.
+        GTHarness.Run(Sub()
+                          Draw(NewDocument().toolText, 100, 100, 800, 300)
+                          TypeAndEnter(GTHarness.MainForm().mnuTextLineHeight, Member(Of UITrackTextBar)(GTHarness.FormField("m_Text"), "m_LineHeightValue"), "150")
+                      End Sub)
         OnUI(AddressOf TextJob)
     End Sub
 
     <Fact>
     Public Sub FillTakesColoursGradientAndPicture()
         OnUI(AddressOf FillJob)
+    End Sub
+
+    ''' <summary>With texture folders stripes and stripes2, each category of the picture dialog lists only its own pictures.</summary>
+    <Fact>
+    Public Sub PictureCategoriesListOnlyTheirOwnFolder()
+        Dim textures = Path.Combine(Path.GetDirectoryName(GetType(frmBitmap).Assembly.Location), "textures")
+        For Each name In {"stripes/a.png", "stripes2/b.png"}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(textures, name)))
+            Using b As New Bitmap(8, 8)
+                b.Save(Path.Combine(textures, name), Imaging.ImageFormat.Png)
+            End Using
+        Next
+        ' The dialog reads the folders once a process: it is made to read them again.
+        Dim cache = Function(name As String) GetType(frmBitmap).GetField(name, BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim reload = Sub()
+                         cache("m_TextureList").SetValue(Nothing, Nothing)
+                         DirectCast(cache("m_TabList").GetValue(Nothing), List(Of String)).Clear()
+                     End Sub
+        reload()
+        Dim listed As New Dictionary(Of String, String)
+        Try
+            OnUI(Sub()
+                     Draw(NewDocument().toolRectangle, 200, 200, 400, 300)
+                     WhenShown(Of frmBitmap)(
+                         Sub(d)
+                             For Each c In {"stripes", "stripes2"}
+                                 d.lstCategories.SelectedItem = c
+                                 listed(c) = String.Join(",", d.lstTextures.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                             Next
+                             d.cmdCancel.PerformClick()
+                         End Sub)
+                     Click(Member(Of RibbonButton)(GTHarness.FormField("m_FillBrush"), "m_Bitmap"))
+                 End Sub)
+        Finally
+            Directory.Delete(Path.Combine(textures, "stripes"), True)
+            Directory.Delete(Path.Combine(textures, "stripes2"), True)
+            reload()
+        End Try
+        Assert.Equal("a", listed("stripes"))
+        Assert.Equal("b", listed("stripes2"))
     End Sub
 
     <Fact>
@@ -39,8 +84,8 @@ Public Class HomeTabTests
     End Sub
 
     Private Shared Sub TextJob()
-        Dim f = NewDocument()
-        Dim t = DirectCast(Draw(f.toolText, 100, 100, 800, 300), TextObject)
+        Dim f = GTHarness.MainForm(), t = DirectCast(f.oObjects.SelectedObjects.Single(), TextObject)
+        Member(Of ContextMenuStrip)(f.mnuTextLineHeight, "m_Popup").Close()
         ' The font box opens the selector, whose rows (30 pixels) show the fonts: the current one on white, the others on black.
         Dim fonts = DirectCast(f.cboRFontName.Control, UIFontComboBox)
         Invoke(fonts, "OnClick", EventArgs.Empty)
@@ -55,7 +100,6 @@ Public Class HomeTabTests
         For Each b In {f.cmdItalic, f.cmdUnderline, f.cmdStrikethrough, f.cmdTextCenter, f.cmdTextVAlignBottom, f.cmdWordWrapping, f.cmdUppercase, f.cmdRTL}
             Click(b)
         Next
-        Slide(Member(Of UITrackTextBar)(GTHarness.FormField("m_Text"), "m_LineHeightValue"), 150)
         Assert.Equal(New Object() {36.0F, GraphicsFontWeight.Bold, GraphicsFontStyle.Italic, True, True, GraphicsTextAlign.Center, GraphicsVerticalAlign.Bottom,
                                    GraphicsWordWrapping.NoWrap, GraphicsTextEffect.UpperCase, GraphicsReadingDirection.FlowDirectionRightToLeft, 1.5F},
                      New Object() {t.FontSize, t.FontWeight, t.FontStyle, t.HasDecoration(GraphicsTextDecorationLocation.Underline), t.HasDecoration(GraphicsTextDecorationLocation.Strikethrough),
@@ -64,7 +108,7 @@ Public Class HomeTabTests
             Click(mode)
             Assert.Equal(mode.Tag, t.AutoSize)
         Next
-        Assert.Equal({"字体", "字号", "FontWeight", "斜体", "文本效果", "文本效果", "文本水平对齐", "文本垂直对齐", "文本自动换行", "文本大写", "文本从右到左", "行距", "文本自动缩放"},
+        Assert.Equal({"行距", "字体", "字号", "FontWeight", "斜体", "文本效果", "文本效果", "文本水平对齐", "文本垂直对齐", "文本自动换行", "文本大写", "文本从右到左", "文本自动缩放"},
                      UndoNames().Skip(1).Take(13))
         Dim x = Saved().SelectSingleNode("//Object[@Type='TextBlock']")
         Assert.Equal({"36", "Bold", "Italic", "Center", "1.5", "Fit"}, {"FontSize", "FontWeight", "FontStyle", "TextAlign", "LineSpacing", "AutoSize"}.Select(Function(n) x(n).InnerText))
@@ -321,6 +365,19 @@ Public Class HomeTabTests
         Dim tb = DirectCast(bar.Controls.Find("tbTrack", True)(0), TrackBar)
         tb.Value = v
         Invoke(tb, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+    End Sub
+
+    ' Opens a ribbon drop-down, types text into the box of the slider it hosts and sends Enter
+    ' there; the window's message loop hands the key on once this run ends.
+    Private Shared Sub TypeAndEnter(menu As RibbonMenu, bar As UITrackTextBar, text As String)
+        GetType(RibbonMenu).GetMethod("OpenDropDown", NonPublic).Invoke(menu, {GetType(RibbonItem).GetProperty("View", NonPublic).GetValue(menu)})
+        ' The pointer over the box selects its item; a click there gives the box the focus.
+        Member(Of ContextMenuStrip)(menu, "m_Popup").Items.OfType(Of ToolStripControlHost)().Single(Function(h) h.Control Is bar).Select()
+        bar.tbValue.Focus()
+        bar.tbValue.Text = text
+        Dim ui = GetType(Form).Assembly, msg = ui.GetType("System.Windows.Forms.Msg")
+        ui.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic Or BindingFlags.Static, Nothing, {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing).Invoke(Nothing,
+            {bar.tbValue.Handle, [Enum].ToObject(msg, &H100), New IntPtr(Keys.Enter), IntPtr.Zero})
     End Sub
 
     ' Does what a modal dialog of type T needs once it shows.
