@@ -295,19 +295,10 @@ Namespace C1.Win.C1Ribbon
 
     ''' <summary>A group on a tab: its items in columns, its caption under them.</summary>
     Public Class RibbonGroup
-        Inherits RibbonItem
+        Inherits RibbonToolBar
 
-        Public Sub New()
-            Items = New RibbonItemCollection(Me, Nothing, AddressOf ItemsChanged)
-        End Sub
-
-        Public ReadOnly Property Items As RibbonItemCollection
         ''' <summary>The image a collapsed group would show.</summary>
         Public Property Image As Image
-
-        Private Sub ItemsChanged()
-            If m_View IsNot Nothing Then DirectCast(m_View, ItemPanel).Fill(Items)
-        End Sub
 
         Friend Overrides Function CreateView() As Control
             Dim p As New ItemPanel(True)

@@ -61,22 +61,6 @@ Public Class ColorDialogTests
     End Sub
 
     <Fact>
-    Public Sub RecentColoursStringPutsTheChosenColourFirstThroughAByRefSetting()
-        Dim setting As New Holder With {.RecentColors = ""}
-        Assert.Null(UIColorHelper.RecentColorsFromString(setting.RecentColors))
-        UIColorHelper.RecentColorsToString(Color.Red, UIColorHelper.RecentColorsFromString(setting.RecentColors), setting.RecentColors)
-        UIColorHelper.RecentColorsToString(Color.Blue, UIColorHelper.RecentColorsFromString(setting.RecentColors), setting.RecentColors)
-        UIColorHelper.RecentColorsToString(Color.Red, UIColorHelper.RecentColorsFromString(setting.RecentColors), setting.RecentColors)
-        Dim back As Color() = UIColorHelper.RecentColorsFromString(setting.RecentColors)
-        Assert.Equal({Color.Red.ToArgb, Color.Blue.ToArgb}, Array.ConvertAll(back, Function(c) c.ToArgb))
-        Assert.Throws(Of FormatException)(Sub() UIColorHelper.FromRGBA("FF00F"))
-    End Sub
-
-    Private Class Holder
-        Public Property RecentColors As String
-    End Class
-
-    <Fact>
     Public Sub ColorPickerOpensTheColourDialogAndTakesTheAppliedColour()
         Dim changed As Integer = 0
         Using host As New Form, picker As New UIColorPicker

@@ -72,10 +72,6 @@ Namespace GraphicsEngine
         Public ReadOnly Property EventType As GraphicsEventType
         Public ReadOnly Property DataName As String
 
-        Public Function Matches(ByVal t As GraphicsEventType, ByVal dataName As String) As Boolean
-            Return EventType = t AndAlso String.Equals(Me.DataName, If(dataName, ""), StringComparison.OrdinalIgnoreCase)
-        End Function
-
         Public Overrides Function ToString() As String
             If DataName = "" Then Return EventType.ToString()
             Return EventType.ToString() & " " & DataName

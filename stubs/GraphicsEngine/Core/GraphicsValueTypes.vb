@@ -184,11 +184,6 @@ Namespace GraphicsEngine
             Me.Numerator = numerator
             Me.Denominator = denominator
         End Sub
-
-        Public Function ToSingle() As Single
-            If Denominator = 0 Then Return 0
-            Return CSng(Numerator / Denominator)
-        End Function
     End Structure
 
 End Namespace

@@ -245,14 +245,6 @@ Namespace GraphicsEngine
             Next
         End Sub
 
-        Public Function FindObject(ByVal name As String) As GraphicsObject
-            Dim root = GetRootComposition()
-            For Each o In root.GetAllObjects()
-                If String.Equals(o.Name, name, StringComparison.OrdinalIgnoreCase) Then Return o
-            Next
-            Return Nothing
-        End Function
-
         ''' <summary>Gives o (and the objects inside it) a free name where it has none or one already taken.</summary>
         Friend Sub AssignNames(ByVal o As GraphicsObject)
             Dim taken As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -273,15 +265,6 @@ Namespace GraphicsEngine
                 taken.Add(x.Name)
             Next
         End Sub
-
-        ''' <summary>The first of baseName1, baseName2, ... that no object has.</summary>
-        Public Function GetFreeName(ByVal baseName As String) As String
-            Dim i As Integer = 1
-            While FindObject(baseName & i) IsNot Nothing
-                i += 1
-            End While
-            Return baseName & i
-        End Function
 
         ''' <summary>Points references to an object (mask, bounding box, animations) at its new name.</summary>
         Public Sub UpdateReferences(ByVal oldName As String, ByVal newName As String)

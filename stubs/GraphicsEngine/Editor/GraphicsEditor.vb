@@ -323,7 +323,7 @@ Namespace GraphicsEngine
         Private Function NewObject(ByVal typeName As String, ByVal v As GraphicsVector2) As GraphicsObject
             Dim t As Type = GraphicsTypeRegistry.FindType(typeName)
             If t Is Nothing OrElse Not GetType(GraphicsObject).IsAssignableFrom(t) Then Return Nothing
-            Dim o = DirectCast(Activator.CreateInstance(t, New Object() {m_Composition}), GraphicsObject)
+            Dim o = DirectCast(Activator.CreateInstance(t, True), GraphicsObject)
             Dim size As New GraphicsVector(200, 200, 0)
             If TypeOf o Is TickerObject Then
                 size = New GraphicsVector(Math.Max(200, m_Composition.Size.Width - v.X), 80, 0)

@@ -288,18 +288,7 @@ Namespace GraphicsEngine
 
         ''' <summary>Undoes the steps back to and including s.</summary>
         Public Sub Undo(ByVal s As GraphicsEditorChangeSet)
-            If Not m_Done.Contains(s) Then Exit Sub
-            Apply(Sub()
-                      Dim last As GraphicsEditorChangeSet
-                      Do
-                          last = m_Done(m_Done.Count - 1)
-                          m_Done.RemoveAt(m_Done.Count - 1)
-                          For i As Integer = last.Changes.Count - 1 To 0 Step -1
-                              last.Changes(i).Undo()
-                          Next
-                          m_Undone.Add(last)
-                      Loop Until last Is s
-                  End Sub)
+            Move(m_Done, m_Undone, s, True)
         End Sub
 
         Public Sub Redo()
@@ -308,16 +297,21 @@ Namespace GraphicsEngine
 
         ''' <summary>Redoes the undone steps up to and including s.</summary>
         Public Sub Redo(ByVal s As GraphicsEditorChangeSet)
-            If Not m_Undone.Contains(s) Then Exit Sub
+            Move(m_Undone, m_Done, s, False)
+        End Sub
+
+        ''' <summary>Takes the steps from the top of one stack down to and including s, undoes or redoes each, and puts it on the other.</summary>
+        Private Sub Move(ByVal source As List(Of GraphicsEditorChangeSet), ByVal target As List(Of GraphicsEditorChangeSet), ByVal s As GraphicsEditorChangeSet, ByVal undo As Boolean)
+            If Not source.Contains(s) Then Exit Sub
             Apply(Sub()
                       Dim last As GraphicsEditorChangeSet
                       Do
-                          last = m_Undone(m_Undone.Count - 1)
-                          m_Undone.RemoveAt(m_Undone.Count - 1)
-                          For Each c In last.Changes
-                              c.Redo()
+                          last = source(source.Count - 1)
+                          source.RemoveAt(source.Count - 1)
+                          For i As Integer = 0 To last.Changes.Count - 1
+                              If undo Then last.Changes(last.Changes.Count - 1 - i).Undo() Else last.Changes(i).Redo()
                           Next
-                          m_Done.Add(last)
+                          target.Add(last)
                       Loop Until last Is s
                   End Sub)
         End Sub

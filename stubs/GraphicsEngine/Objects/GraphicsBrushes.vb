@@ -391,37 +391,16 @@ Namespace GraphicsEngine
     <GraphicsTypeName("Ellipse", "椭圆")>
     Public Class EllipseObject
         Inherits StrokeObjectBase
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal composition As GraphicsCompositionBase)
-            MyBase.New(composition)
-        End Sub
     End Class
 
     <GraphicsTypeName("Triangle", "三角形")>
     Public Class TriangleObject
         Inherits StrokeObjectBase
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal composition As GraphicsCompositionBase)
-            MyBase.New(composition)
-        End Sub
     End Class
 
     <GraphicsTypeName("RightTriangle", "直角三角形")>
     Public Class RightTriangleObject
         Inherits StrokeObjectBase
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal composition As GraphicsCompositionBase)
-            MyBase.New(composition)
-        End Sub
     End Class
 
     ''' <summary>A QR code of Text, drawn in the fill colour.</summary>

@@ -20,12 +20,6 @@ Namespace GraphicsEngine
             End Using
         End Sub
 
-        Public Function GetResource(ByVal name As String) As Image
-            Dim img As Image = Nothing
-            m_Images.TryGetValue(name, img)
-            Return img
-        End Function
-
         Protected Overrides Sub DisposeInternal()
             For Each img In m_Images.Values
                 img.Dispose()
