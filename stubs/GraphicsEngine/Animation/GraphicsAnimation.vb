@@ -498,12 +498,6 @@ Namespace GraphicsEngine.GraphicsAnimation
             End Get
         End Property
 
-        Public ReadOnly Property Current As GraphicsStoryboard
-            Get
-                Return m_Current
-            End Get
-        End Property
-
         Public Sub Enqueue(ByVal sb As GraphicsStoryboard)
             m_Queue.Enqueue(sb)
             If m_Current Is Nothing Then StartNext()

@@ -124,12 +124,6 @@ Namespace GraphicsEngine
         Private Sub Changed()
             If Owner IsNot Nothing Then Owner.OnChanged("")
         End Sub
-
-        Public Function ToArray() As Object()
-            Dim a(Count - 1) As Object
-            CopyTo(a, 0)
-            Return a
-        End Function
     End Class
 
     ''' <summary>The property bag: named properties with defaults, values, aliases and change notification.</summary>

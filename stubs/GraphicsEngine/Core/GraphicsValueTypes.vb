@@ -160,12 +160,6 @@ Namespace GraphicsEngine
             End Get
         End Property
 
-        Public Shared ReadOnly Property Transparent As ColorF
-            Get
-                Return New ColorF(0, 0, 0, 0)
-            End Get
-        End Property
-
         Public Shared Operator =(ByVal a As ColorF, ByVal b As ColorF) As Boolean
             Return a.R = b.R AndAlso a.G = b.G AndAlso a.B = b.B AndAlso a.A = b.A
         End Operator

@@ -38,12 +38,6 @@ Namespace GraphicsEngine
             m_Factory = factory
         End Sub
 
-        Public ReadOnly Property Factory As GraphicsFactory
-            Get
-                Return m_Factory
-            End Get
-        End Property
-
         Public ReadOnly Property BitmapCache As GraphicsBitmapCache
             Get
                 Return m_BitmapCache
@@ -63,21 +57,13 @@ Namespace GraphicsEngine
     Public Class GraphicsFactory
         Inherits GraphicsBase
 
-        Private ReadOnly m_FrameRate As GraphicsRational
         Private ReadOnly m_UserInterface As New GraphicsUserInterface
         Private ReadOnly m_Renderer As New GraphicsRenderer
         Private ReadOnly m_Device As GraphicsDevice
 
         Protected Sub New(ByVal frameRate As GraphicsRational)
-            m_FrameRate = frameRate
             m_Device = New GraphicsDevice(Me)
         End Sub
-
-        Public ReadOnly Property FrameRate As GraphicsRational
-            Get
-                Return m_FrameRate
-            End Get
-        End Property
 
         Public ReadOnly Property Device As GraphicsDevice
             Get
