@@ -379,7 +379,7 @@ Partial Public Class UIAnimationsManager
             Next
             ' Playback moves to the new stage only while a timeline is active, so a stopped
             ' preview stays stopped.
-            If m_Composition.TimelineState <> GraphicsTimelineState.None Then
+            If m_Composition.TimelineState <> GraphicsTimelineState.Stopped Then
                 m_Composition.BeginStoryboard(m_CurrentEvent.EventType, "")
             End If
         End If

@@ -204,6 +204,8 @@ Public Class TransitionsTests
                               seen.Add(frm.cboTransition.Text)
                           Next
                           Assert.Equal({"ShowFinished", "DataShow", "Show", "DataShow"}, seen)
+                          ' A stopped preview stays stopped.
+                          Assert.Equal(GraphicsTimelineState.Stopped, Root().TimelineState)
                       End Sub)
     End Sub
 
