@@ -625,10 +625,10 @@ Partial Public Class UIAnimationsManager
             Dim style As GraphicsInterpolation = CType(UIHelper.GetEnumFromCombo(m_Style, animationBuilder.Interpolation), GraphicsInterpolation)
 
             ' The combo texts were produced with ToString under the current culture, and TryParse
-            ' reads them back under the same culture.
-            Single.TryParse(m_Duration.Value, duration)
-            Single.TryParse(m_Delay.Value, delay)
-            Single.TryParse(m_Speed.Value, speed)
+            ' reads them back under the same culture. Text that is no number keeps the builder's value.
+            If Not Single.TryParse(m_Duration.Value, duration) Then duration = animationBuilder.Duration
+            If Not Single.TryParse(m_Delay.Value, delay) Then delay = animationBuilder.Delay
+            If Not Single.TryParse(m_Speed.Value, speed) Then speed = animationBuilder.Speed
 
             ' Builders whose values already match the controls are skipped. This keeps
             ' UpdateOptions' own writes from producing an undo step or restarting continuous

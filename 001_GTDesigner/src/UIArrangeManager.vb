@@ -82,7 +82,7 @@ Public Class UIArrangeManager
         Next
         ctx.Items.Add("-")
         m_GroupMenu = ctx.Items.Add(m_Group.Text)
-        m_Menus = New ToolStripItem() {m_BringForwardCMenu, m_BringForwardCMenu2, m_BringToFrontCMenu, m_SendBackwardCMenu, m_SendBackwardCMenu2, m_SendToBackCMenu, m_GroupMenu}
+        m_Menus = New ToolStripItem() {m_BringForwardCMenu, m_BringForwardCMenu2, m_BringToFrontCMenu, m_SendBackwardCMenu, m_SendBackwardCMenu2, m_SendToBackCMenu, m_AlignCMenu, m_DockCMenu, m_GroupMenu}
     End Sub
 
     Public Sub SetObjectManager(ByVal o As UIObjectsManager)

@@ -274,6 +274,7 @@ Public Class UIBrushManager : Inherits UIManagerBase
     End Sub
 
     Private Sub m_Gradient_Click(sender As Object, e As EventArgs) Handles m_Gradient.Click
+        If m_Brush Is Nothing Then Exit Sub
         Dim t = m_Brush.Type
         ' Any non-gradient brush opens the editor as a linear gradient.
         If t <> GraphicsEngine.GraphicsBrushType.LinearGradient And t <> GraphicsEngine.GraphicsBrushType.RadialGradient Then

@@ -188,6 +188,8 @@ Public Class UIDragNumberBox
     End Sub
 
     Private Sub txtValue_GotFocus(sender As Object, e As System.EventArgs) Handles txtValue.GotFocus
+        ' The box gets a new, visible caret with the focus.
+        m_CaretVisible = True
         UpdateCaret()
     End Sub
 

@@ -107,8 +107,10 @@ Public Class UIEffectsManager : Inherits UIManagerBase
                 shp.Dimensions = New GraphicsVector(64, 36, 0)
                 SetShadow(shp, rbi.Tag)
                 Using str As System.IO.Stream = m_Preview.GetThumbnail(shp)
-                    Dim img As Image = Image.FromStream(str)
-                    rbi.LargeImage = img
+                    ' A copy, since an image read from a stream needs that stream open.
+                    Using img As Image = Image.FromStream(str)
+                        rbi.LargeImage = New Bitmap(img)
+                    End Using
                 End Using
             End Using
         Next
@@ -129,8 +131,10 @@ Public Class UIEffectsManager : Inherits UIManagerBase
                 shp.Dimensions = New GraphicsVector(48, 27, 0)
                 SetReflection(shp, rbi.Tag)
                 Using str As System.IO.Stream = m_Preview.GetThumbnail(shp)
-                    Dim img As Image = Image.FromStream(str)
-                    rbi.LargeImage = img
+                    ' A copy, since an image read from a stream needs that stream open.
+                    Using img As Image = Image.FromStream(str)
+                        rbi.LargeImage = New Bitmap(img)
+                    End Using
                 End Using
             End Using
         Next

@@ -35,13 +35,13 @@ Public Class UIFontComboBox
     End Sub
 
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        ' The form is reused until disposed, so the starting index is set only at creation.
+        ' The form is reused until disposed; it starts at the font selected now.
         If m_Form Is Nothing OrElse m_Form.IsDisposed Then
             m_Form = New frmFontSelector()
             m_Form.m_FontRenderer = m_FontList
-            m_Form.m_SelectedIndex = SelectedIndex
             m_Form.m_Callback = AddressOf OnCompleted
         End If
+        m_Form.m_SelectedIndex = SelectedIndex
 
         ' Screen origin plus Height puts the form directly below the box. Manual start is needed
         ' for Location to apply.

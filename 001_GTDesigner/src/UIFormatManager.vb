@@ -328,10 +328,11 @@ Public Class UIFormatManager
     Private Function GetVectorDegrees(current As GraphicsEngine.GraphicsVector, txtX As UIDragNumberBox, txtY As UIDragNumberBox, txtZ As UIDragNumberBox) As GraphicsEngine.GraphicsVector
         ' The boxes are in degrees and Transform.Rotate holds radians, so each component is
         ' converted on the way back. For example, 90 in a box becomes about 1.5708.
+        ' A box holding an invalid value keeps that component, already in radians.
         GetVectorDegrees = GetVector(current, txtX, txtY, txtZ)
-        GetVectorDegrees.X = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.X)
-        GetVectorDegrees.Y = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.Y)
-        GetVectorDegrees.Z = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.Z)
+        If txtX.IsValueValid Then GetVectorDegrees.X = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.X)
+        If txtY.IsValueValid Then GetVectorDegrees.Y = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.Y)
+        If txtZ.IsValueValid Then GetVectorDegrees.Z = GraphicsEngine.GraphicsHelper.DegreesToRadians(GetVectorDegrees.Z)
     End Function
 
     ''' <summary>

@@ -58,9 +58,13 @@ Public Class UIGradientSlider
     End Property
 
     Public Sub Remove(ByVal i As UIGradientItem)
-        ' End stops are ignored. Removing does not raise ItemChanged or SelectedItemChanged.
+        ' End stops are ignored. Removing the selected stop selects the first stop.
         If IsFirstOrLast(i) = True Then Return
         m_Ranges.Remove(i)
+        If m_Selected Is i Then
+            m_Selected = m_Ranges(0)
+            OnSelectedItemChanged()
+        End If
         Invalidate()
     End Sub
 
@@ -86,11 +90,14 @@ Public Class UIGradientSlider
                 m_Selected = cItem
                 OnSelectedItemChanged()
                 Invalidate()
+                ' A stop taken for dragging stays the selected one.
+                If m_Drag IsNot Nothing Then Exit For
             End If
         Next
     End Sub
 
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseMove(e)
         If m_Drag IsNot Nothing Then
             ' m_DragLast is updated before the zero check, so each move is measured from the
             ' previous mouse position.
@@ -112,6 +119,7 @@ Public Class UIGradientSlider
     End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
+        MyBase.OnMouseUp(e)
         m_Drag = Nothing
     End Sub
 

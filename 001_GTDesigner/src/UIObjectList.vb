@@ -475,6 +475,8 @@ Public Class UIObjectList
 
                 ' The "Object" string is the marker that IsObjectDrag checks for.
                 DoDragDrop("Object", DragDropEffects.Move)
+                ' The drag has ended, dropped or not, so the next one gathers its rows again.
+                m_DraggedItems.Clear()
             End If
         End If
     End Sub
@@ -486,7 +488,6 @@ Public Class UIObjectList
     End Sub
     Protected Overrides Sub OnDragLeave(ByVal e As System.EventArgs)
         MyBase.OnDragLeave(e)
-        m_DraggedItems.Clear()
     End Sub
     Private Function IsObjectDrag(ByVal e As DragEventArgs) As Boolean
         Dim obj As IDataObject = e.Data

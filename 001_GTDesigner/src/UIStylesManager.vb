@@ -178,7 +178,9 @@ Partial Public Class UIStylesManager
 
                                 Dim t As New StyleTemplate
                                 t.Name = sub_obj.Name
-                                t.Preview = System.Drawing.Image.FromStream(sms)
+                                Using img As System.Drawing.Image = System.Drawing.Image.FromStream(sms)
+                                    t.Preview = New System.Drawing.Bitmap(img)
+                                End Using
                                 t.TypeName = sub_obj.XMLAttribute.TypeName
 
                                 ' A new XmlDocument is created for each template to own the node

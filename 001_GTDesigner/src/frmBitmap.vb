@@ -96,7 +96,10 @@ Public Class frmBitmap
 
         For Each tPath As String In Directory.GetFiles(szDir)
 
-            m_TextureList.Images.Add(tPath, Image.FromFile(tPath))
+            ' A copy goes into the list, so the file is let go.
+            Using img As Image = Image.FromFile(tPath)
+                m_TextureList.Images.Add(tPath, New Bitmap(img))
+            End Using
 
         Next
 

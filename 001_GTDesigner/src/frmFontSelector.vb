@@ -106,8 +106,8 @@ Public Class frmFontSelector
 
         Dim sz As Size = New Size(Me.Width, Me.Height)
 
-        ' Rows are 30 pixels tall, so a 600 pixel form shows 20 fonts.
-        m_FontsPerPage = sz.Height \ 30
+        ' Rows are 30 pixels tall, so a 600 pixel form shows 20 fonts, or as many as there are.
+        m_FontsPerPage = Math.Min(sz.Height \ 30, m_FontRenderer.Count)
         m_Bitmap = New Bitmap(sz.Width, sz.Height)
 
         ' The top visible row runs from 0 to Count minus the rows per page, so the last page is
@@ -189,6 +189,10 @@ Public Class frmFontSelector
 
     Private Sub frmFontSelector_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.DrawImage(m_Bitmap, Point.Empty)
+    End Sub
+
+    Private Sub frmFontSelector_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        m_Bitmap.Dispose()
     End Sub
 
     Private Sub frmFontSelector_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel

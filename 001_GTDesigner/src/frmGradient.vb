@@ -9,6 +9,7 @@ Public Class frmGradient
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         ' Applied is raised before DialogResult is set, so handlers run while the dialog is still
         ' open.
+        m_Applied = True
         RaiseEvent Applied(Me, e)
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
@@ -111,7 +112,7 @@ Public Class frmGradient
         RaiseEvent Applied(Me, e)
     End Sub
     Private Sub frmGradient_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Recent colours are saved only if Apply was clicked.
+        ' Recent colours are saved only if Apply or OK was clicked.
         If m_Applied Then
             SaveRecentColors()
         End If

@@ -386,17 +386,20 @@ Partial Public Class frmmain
         ' Kept for the save prompt in PromptSave.
         m_Title = szFilename
     End Sub
-    Private Sub SaveDocument()
+    ''' <summary>Asks for a file name and saves there; False when the dialog was cancelled.</summary>
+    Private Function SaveDocument() As Boolean
 
         Using sav As New SaveFileDialog
             sav.DefaultExt = ".gtzip"
             sav.Filter = GT_FILTER
             If sav.ShowDialog() = DialogResult.OK Then
                 SaveDocument(sav.FileName)
+                Return True
             End If
         End Using
+        Return False
 
-    End Sub
+    End Function
     Private Sub SaveDocument(szFilename As String)
         Dim doc As GraphicsDocumentXML = Nothing
         ' The extension check ignores case. A .gtzip file gets a 640x360 thumbnail. Any other
@@ -599,10 +602,10 @@ Partial Public Class frmmain
             ' An undo checkpoint count above zero is the only test for unsaved changes.
             If m_Instance.Composition.Undo.CheckpointCount > 0 Then
                 ' Yes always opens the Save dialog, even when the document already has a file
-                ' name. Only Cancel returns False and stops the caller.
+                ' name. Cancel, here or in that dialog, returns False and stops the caller.
                 result = UIHelper.MessageBox("是否保存对以下文档的更改：" + Me.m_Title + "?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
                 If result = MsgBoxResult.Yes Then
-                    SaveDocument()
+                    If Not SaveDocument() Then Return False
                 ElseIf result = MsgBoxResult.Cancel Then
                     Return False
                 End If

@@ -48,12 +48,12 @@ Public Class UIColorBox
         pos.X = pos.X * m_BitmapSize.Width
         pos.Y = pos.Y * m_BitmapSize.Height
         ' The clamp is needed because X equal to Width would index column 360. Dragging can also
-        ' report points outside the control.
+        ' report points outside the control. The pixel taken is the one the point lies in.
         If pos.X >= m_BitmapSize.Width Then pos.X = m_BitmapSize.Width - 1
         If pos.Y >= m_BitmapSize.Height Then pos.Y = m_BitmapSize.Height - 1
         If pos.X < 0 Then pos.X = 0
         If pos.Y < 0 Then pos.Y = 0
-        Dim col As Color = m_Colors.GetPixel(CInt(pos.X), CInt(pos.Y))
+        Dim col As Color = m_Colors.GetPixel(CInt(Math.Floor(pos.X)), CInt(Math.Floor(pos.Y)))
         ' Bitmap pixels are opaque, so the current alpha is kept.
         col = Color.FromArgb(CInt(m_Color.A), CInt(col.R), CInt(col.G), CInt(col.B))
         Me.Color = col

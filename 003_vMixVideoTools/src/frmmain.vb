@@ -71,8 +71,8 @@ Public Class frmmain
             End If
             txtSource.Text = openDialog_.FileName
             txtDest.Text = selectedTask_.GetDestinationFilename(openDialog_.FileName)
-            ' Lock the task so the destination name and the filters stay matched to the task the
-            ' source was picked for.
+            ' Lock the task until the source is converted, so the destination name and the filters
+            ' stay matched to the task the source was picked for.
             cboTask.Enabled = False
         End Using
     End Sub
@@ -119,17 +119,19 @@ Public Class frmmain
                 startInfo_.FileName = My.Application.Info.DirectoryPath & "\streaming\ffmpeg2.exe"
             End If
             startInfo_.Arguments = selectedTask_.GetArguments(txtSource.Text, txtDest.Text)
-            Dim ffmpeg_ As Process = Process.Start(startInfo_)
-            ' This blocks the UI thread, so the window does not respond until FFmpeg finishes.
-            ffmpeg_.WaitForExit()
-            If ffmpeg_.ExitCode <> 0 Then
-                _Error("处理文件时出错：" & ffmpeg_.ExitCode)
-                Return
-            End If
+            Using ffmpeg_ As Process = Process.Start(startInfo_)
+                ' This blocks the UI thread, so the window does not respond until FFmpeg finishes.
+                ffmpeg_.WaitForExit()
+                If ffmpeg_.ExitCode <> 0 Then
+                    _Error("处理文件时出错：" & ffmpeg_.ExitCode)
+                    Return
+                End If
+            End Using
             ' After clearing, both boxes are empty and equal, so another Convert is rejected until
-            ' a new source is chosen.
+            ' a new source is chosen, for this task or another.
             txtSource.Text = ""
             txtDest.Text = ""
+            cboTask.Enabled = True
             MsgBox("转换完成！", MsgBoxStyle.Information)
         Catch ex As Exception
             _Error(ex.Message)

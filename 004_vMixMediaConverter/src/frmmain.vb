@@ -4,6 +4,8 @@ Imports GraphicsUI
 Public Class frmmain
     Private WithEvents m_CurrentTask As ConvertTask
     Private m_Converting As Boolean = False
+    ' Counts the runs, so a cancelled run's worker knows that a new run has begun.
+    Private m_Run As Integer = 0
 
     Private Sub frmmain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
@@ -164,6 +166,8 @@ Public Class frmmain
             DoCompleted()
         Else
             m_Converting = True
+            m_Run += 1
+            Dim run As Integer = m_Run
             cmdConvert.Text = "取消转换"
             EnableDisableUI(False)
 
@@ -193,14 +197,15 @@ Public Class frmmain
 
                                                            ' Cancel sets m_Converting to False through
                                                            ' DoCompleted. The check runs only after Convert
-                                                           ' returns, so the loop stops after the current task.
-                                                           If Not m_Converting Then
+                                                           ' returns, so the loop stops after the current task,
+                                                           ' also when a new run has begun meanwhile.
+                                                           If Not m_Converting OrElse run <> m_Run Then
                                                                Exit For
                                                            End If
                                                        Next
 
                                                        BeginInvoke(Sub()
-                                                                       DoCompleted()
+                                                                       If run = m_Run Then DoCompleted()
                                                                    End Sub)
                                                    End Sub)
         End If

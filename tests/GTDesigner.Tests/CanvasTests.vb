@@ -124,13 +124,17 @@ Public Class CanvasTests
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
 
-    ''' <summary>Drags a row of the layers list onto another: the row under the pointer takes the drop, then the drag ends.</summary>
-    Private Sub DragRow(fromRow As Integer, toRow As Integer)
+    ''' <summary>
+    ''' Drags a row of the layers list onto another: the row under the pointer takes the drop, then the drag ends.
+    ''' With leaving, the pointer leaves the list and comes back before the drop.
+    ''' </summary>
+    Private Sub DragRow(fromRow As Integer, toRow As Integer, Optional leaving As Boolean = False)
         Dim list = frm.oObjects, p = list.PointToScreen(New Point(100, toRow * 30 + 15))
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick,
             Sub()
                 t.Stop()
+                If leaving Then GetType(Control).GetMethod("OnDragLeave", NP).Invoke(list, {EventArgs.Empty})
                 GetType(Control).GetMethod("OnDragDrop", NP).Invoke(list, {New DragEventArgs(New DataObject("Object"), 1, p.X, p.Y, DragDropEffects.Move, DragDropEffects.Move)})
                 Dim dnd = X11Driver.GetField("Dnd", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
                 dnd.GetType().GetField("tracking", NP).SetValue(dnd, False)
@@ -283,7 +287,7 @@ Public Class CanvasTests
                 ' Rows: Layer2, Ellipse1, Layer1, Rectangle1; then Layer2, Layer1, Rectangle1, Ellipse1.
                 DragRow(1, 2)
                 Assert.Equal({b, a}, Layer(0).Objects)
-                DragRow(3, 2)
+                DragRow(3, 2, leaving:=True)
                 Assert.Equal({a, b}, Layer(0).Objects)
 
                 Click(frm.oObjects, New Point(100, 15))

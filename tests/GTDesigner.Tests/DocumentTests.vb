@@ -268,6 +268,10 @@ Public Class DocumentTests
                 frm.Close()
                 Assert.True(frm.Visible)
                 Assert.Same(before, Inst())
+                ' Yes, then Cancel in the file dialog, also keeps the window and the document.
+                Answer(Press("Yes"), Press("Cancel"))
+                frm.Close()
+                Assert.True(frm.Visible)
 
                 Answer(Press("No"), Format("HD1080"))
                 Click(frm.cmdNew)

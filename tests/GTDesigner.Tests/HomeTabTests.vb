@@ -90,6 +90,8 @@ Public Class HomeTabTests
         Dim fonts = DirectCast(f.cboRFontName.Control, UIFontComboBox)
         Invoke(fonts, "OnClick", EventArgs.Empty)
         Dim sel = Member(Of frmFontSelector)(fonts, "m_Form"), top = sel.vertScroll.Value
+        ' Fewer fonts than the 20 rows also start at the first.
+        Assert.InRange(top, 0, Math.Max(0, fonts.Items.Count - 20))
         Dim cur = sel.m_SelectedIndex, other = If(cur = 0, 1, cur - 1)
         Dim rows = Member(Of Bitmap)(sel, "m_Bitmap")
         Assert.Equal({Color.White.ToArgb(), Color.Black.ToArgb()}, {rows.GetPixel(1, (cur - top) * 30 + 1).ToArgb(), rows.GetPixel(1, (other - top) * 30 + 1).ToArgb()})
@@ -146,6 +148,10 @@ Public Class HomeTabTests
         WhenShown(Of frmGradient)(
             Sub(d)
                 d.cmdAddStop.PerformClick()
+                ' A stop added and removed again: the selection moves to a stop still there.
+                d.cmdAddStop.PerformClick()
+                d.cmdRemoveStop.PerformClick()
+                Assert.Contains(d.gStops.SelectedItem, d.gStops.Items)
                 d.cboGradientType.Text = "RadialGradient"
                 d.tAngle.Value = 45
                 d.cboWrap.Text = "Mirror"

@@ -50,6 +50,14 @@ Public Class ColorDialogTests
     End Sub
 
     <Fact>
+    Public Sub ColourBoxLargerThanItsBitmapTakesItsLastPixel()
+        Using box As New UIColorBox With {.Size = New Size(800, 600)}
+            UserInput.Mouse(box, "OnMouseClick", 799, 599)
+            Assert.Equal(255, CInt(box.Color.R))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CancelLeavesTheColourUnapplied()
         Using dlg As New frmColorDialog
             dlg.SelectedColor = Color.FromArgb(10, 20, 30)

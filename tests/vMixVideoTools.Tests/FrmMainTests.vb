@@ -98,11 +98,13 @@ Public Class FrmMainTests
                      New With {.Task = 2, .Source = MakeClip("c.avi", "-c:v mpeg4"), .Dest = "\c.repaired.avi", .Output = "c.repaired.avi"}}
         For Each job_ In jobs_
             m_Form.cboTask.SelectedIndex = job_.Task
-            m_Form.txtSource.Text = job_.Source
+            ' A browsed source locks the task until it is converted.
+            If job_.Task = 0 Then Click(m_Form.cmdBrowseSource, job_.Source) Else m_Form.txtSource.Text = job_.Source
             m_Form.txtDest.Text = m_Dir & job_.Dest
             Click(m_Form.cmdConvert)
             Assert.Equal("转换完成！", m_Messages.Last())
             Assert.Equal("", m_Form.txtSource.Text & m_Form.txtDest.Text)
+            Assert.True(m_Form.cboTask.Enabled)
             Assert.True(New FileInfo(Path.Combine(m_Dir, job_.Output)).Length > 0, job_.Output)
         Next
         Using frame_ As New Bitmap(Path.Combine(m_Dir, "b00001.png"))
