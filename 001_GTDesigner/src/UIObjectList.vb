@@ -486,9 +486,6 @@ Public Class UIObjectList
             drgevent.Effect = Windows.Forms.DragDropEffects.Move
         End If
     End Sub
-    Protected Overrides Sub OnDragLeave(ByVal e As System.EventArgs)
-        MyBase.OnDragLeave(e)
-    End Sub
     Private Function IsObjectDrag(ByVal e As DragEventArgs) As Boolean
         Dim obj As IDataObject = e.Data
         If obj IsNot Nothing Then
