@@ -306,6 +306,9 @@ Public Class UIObjectList
         ' Reset first, so that clicks on the eye, the lock or empty space never lead to
         ' ObjectClickUp.
         SetClickedItem(Nothing)
+        ' A drag ended without a drop leaves its rows until here, as the drop itself can still
+        ' arrive after DoDragDrop returns; the next drag gathers its rows again.
+        m_DraggedItems.Clear()
 
         Dim item As ObjectItem = HitTest(e.Location)
         If item IsNot Nothing Then
@@ -475,8 +478,6 @@ Public Class UIObjectList
 
                 ' The "Object" string is the marker that IsObjectDrag checks for.
                 DoDragDrop("Object", DragDropEffects.Move)
-                ' The drag has ended, dropped or not, so the next one gathers its rows again.
-                m_DraggedItems.Clear()
             End If
         End If
     End Sub

@@ -126,22 +126,25 @@ Public Class CanvasTests
 
     ''' <summary>
     ''' Drags a row of the layers list onto another: the row under the pointer takes the drop, then the drag ends.
-    ''' With leaving, the pointer leaves the list and comes back before the drop.
+    ''' With leaving, the pointer leaves the list and comes back before the drop; with late, the drop is handled
+    ''' after DoDragDrop has returned, as Mono's X11 drag and drop can do.
     ''' </summary>
-    Private Sub DragRow(fromRow As Integer, toRow As Integer, Optional leaving As Boolean = False)
+    Private Sub DragRow(fromRow As Integer, toRow As Integer, Optional leaving As Boolean = False, Optional late As Boolean = False)
         Dim list = frm.oObjects, p = list.PointToScreen(New Point(100, toRow * 30 + 15))
+        Dim drop = Sub() GetType(Control).GetMethod("OnDragDrop", NP).Invoke(list, {New DragEventArgs(New DataObject("Object"), 1, p.X, p.Y, DragDropEffects.Move, DragDropEffects.Move)})
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick,
             Sub()
                 t.Stop()
                 If leaving Then GetType(Control).GetMethod("OnDragLeave", NP).Invoke(list, {EventArgs.Empty})
-                GetType(Control).GetMethod("OnDragDrop", NP).Invoke(list, {New DragEventArgs(New DataObject("Object"), 1, p.X, p.Y, DragDropEffects.Move, DragDropEffects.Move)})
+                If Not late Then drop()
                 Dim dnd = X11Driver.GetField("Dnd", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
                 dnd.GetType().GetField("tracking", NP).SetValue(dnd, False)
             End Sub
         t.Start()
         Mouse(list, "OnMouseDown", New Point(100, fromRow * 30 + 15))
         Mouse(list, "OnMouseMove", New Point(100, fromRow * 30 + 20))
+        If late Then drop()
         Mouse(list, "OnMouseUp", New Point(100, toRow * 30 + 15))
         t.Dispose()
     End Sub
@@ -289,6 +292,8 @@ Public Class CanvasTests
                 Assert.Equal({b, a}, Layer(0).Objects)
                 DragRow(3, 2, leaving:=True)
                 Assert.Equal({a, b}, Layer(0).Objects)
+                DragRow(2, 3, late:=True)
+                Assert.Equal({b, a}, Layer(0).Objects)
 
                 Click(frm.oObjects, New Point(100, 15))
                 Assert.Equal("Yes,No", Answering("No", Sub() frm.cmdDeleteObject.PerformClick()))
