@@ -20,7 +20,7 @@ Partial Public Class frmmain
         End Try
     End Sub
 
-#Region "宝图操作"
+#Region "文档大小"
 
     Private Sub cmdResize_Click(sender As System.Object, e As System.EventArgs) Handles cmdResize.Click
         ' 调整大小
