@@ -129,7 +129,7 @@ Public Class UITabControl
         Dim rcClient As Rectangle = ClientRectangle
         ' The File button has a fixed width of 40. For a client area at 0,0 this gives (10, 5, 40,
         ' 20).
-        Return New Rectangle(CType((rcClient.X + FILE_PADDING_X), Integer), CType((rcClient.Y + FILE_PADDING_Y), Integer), CType(40, Integer), CType((m_TabHeight - FILE_PADDING_X), Integer))
+        Return New Rectangle(rcClient.X + FILE_PADDING_X, rcClient.Y + FILE_PADDING_Y, 40, m_TabHeight - FILE_PADDING_X)
     End Function
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -143,8 +143,8 @@ Public Class UITabControl
             e.Graphics.FillRectangle(br, rcClient)
 
             Dim rcFile As Rectangle = GetFileRectangle()
-            Using brush2 As New SolidBrush(GraphicsUI.UITheme.MenuColor)
-                e.Graphics.FillRectangle(brush2, rcFile)
+            Using fileBrush As New SolidBrush(GraphicsUI.UITheme.MenuColor)
+                e.Graphics.FillRectangle(fileBrush, rcFile)
                 Using ft As New Font(Me.Font, FontStyle.Bold)
                     TextRenderer.DrawText(e.Graphics, "文件", ft, rcFile, Color.White)
                 End Using

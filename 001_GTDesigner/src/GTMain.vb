@@ -19,8 +19,7 @@ Friend Class GTMain
         ' from it too.
         Kernel32.SetDllDirectory(szPath)
 
-        Dim files = System.IO.Directory.GetFiles(szPath)
-        For Each file In files
+        For Each file In System.IO.Directory.GetFiles(szPath)
             If IO.Path.GetFileName(file).ToLower.EndsWith(".dll") Then
                 Kernel32.LoadLibrary(file)
             End If

@@ -271,7 +271,6 @@ Public Class UIArrangeManager
             ' Every original object is recorded as deleted before any of them is moved.
             For i As Integer = objects.Length - 1 To 0 Step -1
                 Dim o As GraphicsObject = objects(i)
-                Dim oc As GraphicsCompositionRenderBase = o.OwnerComposition
                 uedit.Add(o, GraphicsEditorChangeType.Delete)
             Next
 

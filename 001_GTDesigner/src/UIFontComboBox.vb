@@ -28,10 +28,9 @@ Public Class UIFontComboBox
         Return GraphicsFontBase.GetFontByDisplayName(Text, m_Fonts)
     End Function
 
-    Private Sub OnCompleted(ByVal [state] As Object)
+    Private Sub OnCompleted(ByVal state As Object)
         ' State must convert to an Integer index into Items.
-        Dim value As Integer = CInt([state])
-        SelectedIndex = value
+        SelectedIndex = CInt(state)
     End Sub
 
     Protected Overrides Sub OnClick(ByVal e As EventArgs)

@@ -189,8 +189,7 @@ Public Class UIManagerBase
 
     Protected Function GetColorUI() As GraphicsEngine.ColorF
         Dim c As ColorF = GDIHelper.FromColor(m_ColorPicker.Color)
-        ' The divisor 100.0 must match ALPHA_MAX.
-        c.A = m_ColorPickerAlpha.Value / 100.0
+        c.A = m_ColorPickerAlpha.Value / ALPHA_MAX
         Return c
     End Function
 
@@ -199,7 +198,7 @@ Public Class UIManagerBase
         ' re-apply the colour.
         BeginUpdate()
         ' Alpha 0.25 sets the bar to 25.
-        m_ColorPickerAlpha.Value = c.A * 100.0F
+        m_ColorPickerAlpha.Value = c.A * ALPHA_MAX
         ' The pickers show an opaque colour; transparency lives only on the bar.
         c.A = 1.0F
         m_ColorPicker.Color = GDIHelper.ToColor(c)
@@ -383,14 +382,14 @@ Public Class UIManagerBase
 
     Protected Sub FillObjectMenu(ByVal mnu As RibbonMenu, ByVal itemClick As EventHandler)
         ClearObjectMenu(mnu, itemClick)
-        Dim o1 As GraphicsObject = GetFirstObject()
-        If Not o1 Is Nothing Then
-            Dim comp As GraphicsCompositionRenderBase = o1.OwnerComposition
+        Dim first As GraphicsObject = GetFirstObject()
+        If Not first Is Nothing Then
+            Dim comp As GraphicsCompositionRenderBase = first.OwnerComposition
             If Not comp Is Nothing Then
                 For Each o As GraphicsObject In comp.Objects
                     ' The first selected object is left out; every other object in its
                     ' composition gets an entry.
-                    If Not Object.ReferenceEquals(o, o1) Then
+                    If Not Object.ReferenceEquals(o, first) Then
                         AddHandler CType(mnu.Items.Add(o.Name), RibbonButton).Click, itemClick
                     End If
                 Next

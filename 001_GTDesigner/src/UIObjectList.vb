@@ -36,12 +36,10 @@ Public Class UIObjectList
     End Sub
 
     Protected Sub OnObjectClick(ByVal o() As GraphicsEngine.GraphicsObject)
-        Dim args As New UIObjectEventArgs(o)
-        RaiseEvent ObjectClick(Me, args)
+        RaiseEvent ObjectClick(Me, New UIObjectEventArgs(o))
     End Sub
     Protected Sub OnObjectClickUp(ByVal o As GraphicsEngine.GraphicsObject)
-        Dim args As New UIObjectEventArgs(o)
-        RaiseEvent ObjectClickUp(Me, args)
+        RaiseEvent ObjectClickUp(Me, New UIObjectEventArgs(o))
     End Sub
     Public Overloads Sub Clear()
         ' The rename box is hidden before the rebuild, so a pending rename is dropped rather than
@@ -195,16 +193,16 @@ Public Class UIObjectList
                         item.Element = lo
                         objs.Add(item)
 
-                        Dim gos2() As GraphicsEngine.GraphicsObject = lo.Composition.Objects
-                        If gos2 IsNot Nothing Then
-                            For i As Integer = gos2.Length - 1 To 0 Step -1
-                                Dim item2 As New ObjectItem
-                                item2.Level = 1
-                                item2.Element = gos2(i)
+                        Dim childObjects() As GraphicsEngine.GraphicsObject = lo.Composition.Objects
+                        If childObjects IsNot Nothing Then
+                            For i As Integer = childObjects.Length - 1 To 0 Step -1
+                                Dim childItem As New ObjectItem
+                                childItem.Level = 1
+                                childItem.Element = childObjects(i)
                                 ' Every Level 1 row has an Owner. Level 0 rows leave it as
                                 ' Nothing.
-                                item2.Owner = item
-                                objs.Add(item2)
+                                childItem.Owner = item
+                                objs.Add(childItem)
                             Next
                         End If
                     End If
@@ -343,8 +341,7 @@ Public Class UIObjectList
             End If
 
             If UIHelper.IsShiftKey Then
-                Dim shiftItems() As ObjectItem = GetShiftSelectedItems(item)
-                For Each rangeItem As ObjectItem In shiftItems
+                For Each rangeItem As ObjectItem In GetShiftSelectedItems(item)
                     gos.Add(rangeItem.Element)
                 Next
             End If
@@ -531,9 +528,7 @@ Public Class UIObjectList
                     ' Sources are sent in ascending ZIndex order.
                     l.Sort(New DraggedItemSorter)
 
-                    Dim dest As GraphicsEngine.GraphicsObject = item.Element
-
-                    OnObjectDragged(l.ToArray, dest)
+                    OnObjectDragged(l.ToArray, item.Element)
                 End If
 
             Finally

@@ -99,11 +99,11 @@ Public Class UIObjectsManager
     ''' and Delete keys act on the layer itself.
     ''' </summary>
     Private Function GetSelectedEditor() As GraphicsEditor
-        Dim l = GetLayerEditor()
-        If l IsNot Nothing AndAlso l.SelectedCount = 0 Then
-            l = m_Composition.Editor
+        Dim ed = GetLayerEditor()
+        If ed IsNot Nothing AndAlso ed.SelectedCount = 0 Then
+            ed = m_Composition.Editor
         End If
-        Return l
+        Return ed
     End Function
 
     Private Function GetLayerEditor() As GraphicsEditor
@@ -122,7 +122,7 @@ Public Class UIObjectsManager
             Case Keys.Left, Keys.Up, Keys.Right, Keys.Down, Keys.Delete
                 Dim ed = GetSelectedEditor()
                 If ed IsNot Nothing Then
-                    Dim c As GraphicsCommandKey = 0
+                    Dim c As GraphicsCommandKey = GraphicsCommandKey.None
                     Select Case e.KeyData
                         Case Keys.Up
                             c = GraphicsCommandKey.Up
@@ -216,8 +216,8 @@ Public Class UIObjectsManager
             ' throws InvalidCastException here.
             Dim l = DirectCast(obj, LayerObject)
             m_ObjectsList.SelectObject(l)
-            For Each obj2 In l.Composition.Editor.SelectedObjects
-                m_ObjectsList.SelectObject(obj2)
+            For Each child In l.Composition.Editor.SelectedObjects
+                m_ObjectsList.SelectObject(child)
             Next
         Next
 
@@ -270,19 +270,19 @@ Public Class UIObjectsManager
         If Not m_Composition.Editor.LabelNotchHitTest(ptr) Then
             ' Hit-testing order: the first selected layer comes first, then every layer from the
             ' highest index down. The selected layer is listed twice.
-            For Each l2 In GetAllLayersSelectionOrder()
+            For Each layer In GetAllLayersSelectionOrder()
                 ' ConvertPoint writes layer coordinates into its argument, so each layer starts
                 ' from its own copy of the surface point.
                 Dim ptr2 = ptr
-                If DirectCast(l2, GraphicsObject).ConvertPoint(ptr2) Then
-                    If DirectCast(l2, LayerObject).Composition.Editor.MouseDown(ptr2, UIHelper.IsShiftKey(), UIHelper.IsCtrlKey()) Then
+                If DirectCast(layer, GraphicsObject).ConvertPoint(ptr2) Then
+                    If layer.Composition.Editor.MouseDown(ptr2, UIHelper.IsShiftKey(), UIHelper.IsCtrlKey()) Then
                         ' A click inside an unselected layer makes it the only selected layer. A
                         ' click inside the selected layer keeps it selected, deselects the other
                         ' layers and clears their object selections.
-                        If Not m_Composition.Editor.IsSelected(l2) Then
-                            SelectSingleLayer(l2)
+                        If Not m_Composition.Editor.IsSelected(layer) Then
+                            SelectSingleLayer(layer)
                         Else
-                            UnselectAllObjects(l2, True)
+                            UnselectAllObjects(layer, True)
                         End If
                         UpdateSelectedObjects()
                         Exit Sub
@@ -303,8 +303,7 @@ Public Class UIObjectsManager
     ''' Copies only the root editor's layer selection to the list.
     ''' </summary>
     Private Sub UpdateSelectedLayerUI()
-        Dim objs As GraphicsObject() = m_Composition.Editor.SelectedObjects
-        m_ObjectsList.SelectLayers(objs)
+        m_ObjectsList.SelectLayers(m_Composition.Editor.SelectedObjects)
     End Sub
 
     Protected Function ConvertPoint(p As Point) As Point
@@ -451,7 +450,7 @@ Public Class UIObjectsManager
         End If
     End Sub
 
-    Private Sub m_Objects_VisibilityChanged(sender As Object, e As UIObjectEventArgs) Handles m_ObjectsList.VisibilityChanged
+    Private Sub m_ObjectsList_VisibilityChanged(sender As Object, e As UIObjectEventArgs) Handles m_ObjectsList.VisibilityChanged
         e.TheObject.OwnerComposition.Editor.OnVisibilityChanged(e.TheObject)
     End Sub
 
@@ -509,14 +508,13 @@ Public Class UIObjectsManager
         m_Composition.Editor.SelectObject(l)
     End Sub
 
-    Private Sub m_Objects_ObjectClick(sender As Object, e As UIObjectEventArgs) Handles m_ObjectsList.ObjectClick
+    Private Sub m_ObjectsList_ObjectClick(sender As Object, e As UIObjectEventArgs) Handles m_ObjectsList.ObjectClick
         If e.SrcObjects IsNot Nothing Then
             For Each obj In e.SrcObjects
                 Dim ed As GraphicsEditor = Nothing
                 ' Clicking a layer clears object selections in all layers. Clicking an object
                 ' makes its owning layer the only selected layer.
                 If TypeOf obj Is LayerObject Then
-                    Dim l As LayerObject = obj
                     ed = m_Composition.Editor
 
                     UnselectAllObjects(Nothing, False)
@@ -538,7 +536,6 @@ Public Class UIObjectsManager
     Private Sub m_ObjectsList_ObjectClickUp(sender As Object, e As UIObjectEventArgs) Handles m_ObjectsList.ObjectClickUp
         Dim ed As GraphicsEditor = Nothing
         If TypeOf e.TheObject Is LayerObject Then
-            Dim l As LayerObject = e.TheObject
             ed = m_Composition.Editor
         Else
             ' The owner of a non-layer object must be a LayerObject.
@@ -761,15 +758,15 @@ Public Class UIObjectsManager
                     eu.Add(l, GraphicsEditorChangeType.Remove)
 
                     srcc.Editor.UnselectObject(l)
-                    Dim l2 = srcc.MoveTo(l, dstc, idx)
-                    eu.Add(l2, GraphicsEditorChangeType.Add)
+                    Dim moved = srcc.MoveTo(l, dstc, idx)
+                    eu.Add(moved, GraphicsEditorChangeType.Add)
 
-                    dstc.Editor.SelectObject(l2)
+                    dstc.Editor.SelectObject(moved)
                     idx += 1
                 Next
-                Dim ll = DirectCast(dstc.GetOwner, LayerObject)
-                If ll IsNot Nothing Then
-                    SelectSingleLayer(ll)
+                Dim ownerLayer = DirectCast(dstc.GetOwner, LayerObject)
+                If ownerLayer IsNot Nothing Then
+                    SelectSingleLayer(ownerLayer)
                 End If
 
             Else

@@ -88,11 +88,11 @@ Partial Public Class UIStylesManager
         m_Styles.Items.Clear()
 
 
-        For Each tmp As StyleTemplate In m_Templates
-            Dim g As RibbonGalleryItem = m_Styles.Items.Add(tmp.Name)
+        For Each template As StyleTemplate In m_Templates
+            Dim g As RibbonGalleryItem = m_Styles.Items.Add(template.Name)
 
-            g.LargeImage = tmp.Preview
-            g.Tag = tmp
+            g.LargeImage = template.Preview
+            g.Tag = template
         Next
 
     End Sub
@@ -102,10 +102,10 @@ Partial Public Class UIStylesManager
         If Updating = False Then
             Dim g As RibbonGalleryItem = m_Styles.SelectedItem
             If g IsNot Nothing Then
-                Dim temp As StyleTemplate = g.Tag
+                Dim template As StyleTemplate = g.Tag
                 ' GetAllObjects is checked before the undo step is opened, so nothing is recorded
                 ' when there is no selection.
-                If temp IsNot Nothing AndAlso temp.Style IsNot Nothing AndAlso GetAllObjects() IsNot Nothing Then
+                If template IsNot Nothing AndAlso template.Style IsNot Nothing AndAlso GetAllObjects() IsNot Nothing Then
                     Dim undo As GraphicsEditorUndo = GetEditorUndo()
                     If undo IsNot Nothing Then
 
@@ -133,7 +133,7 @@ Partial Public Class UIStylesManager
                             ignores.Add(NameProp)
                             ignores.Add(AnchorProp)
 
-                            o.FromXML(temp.Style, ignores.ToArray(), temp.TypeName)
+                            o.FromXML(template.Style, ignores.ToArray(), template.TypeName)
 
                         Next
 
@@ -174,11 +174,11 @@ Partial Public Class UIStylesManager
                             ' previews share one size.
                             sub_obj.Width = 64
                             sub_obj.Height = 64
-                            Using sms As System.IO.Stream = sub_obj.RenderToStream()
+                            Using stream As System.IO.Stream = sub_obj.RenderToStream()
 
                                 Dim t As New StyleTemplate
                                 t.Name = sub_obj.Name
-                                Using img As System.Drawing.Image = System.Drawing.Image.FromStream(sms)
+                                Using img As System.Drawing.Image = System.Drawing.Image.FromStream(stream)
                                     t.Preview = New System.Drawing.Bitmap(img)
                                 End Using
                                 t.TypeName = sub_obj.XMLAttribute.TypeName

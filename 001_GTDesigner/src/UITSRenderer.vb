@@ -15,9 +15,6 @@ Public Class UITSRenderer
             Dim b As ToolStripButton = e.Item
             ' The rectangle starts at the origin because item graphics use item-local coordinates.
             Dim bg As Rectangle = New Rectangle(Point.Empty, b.Size)
-            Dim r As Rectangle = bg
-            r.Width -= 1
-            r.Height -= 1
 
             ' Checked or hovered buttons take the theme's light colour. All other buttons are
             ' filled black.

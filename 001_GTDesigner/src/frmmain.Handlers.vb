@@ -76,8 +76,7 @@ Partial Public Class frmmain
         m_Filename = Nothing
         Dim z As GraphicsSize = GraphicsHelper.GetSizeFromFormat(fmt)
         Dim doc As New GraphicsDocument(z.Width, z.Height)
-        Dim g As GraphicsInstance = GTMain.Factory.CreateInstance(doc)
-        UpdateInstance(g)
+        UpdateInstance(GTMain.Factory.CreateInstance(doc))
     End Sub
     ''' <summary>
     ''' The new instance is fully wired to the window, the managers and the transitions before the
@@ -142,8 +141,7 @@ Partial Public Class frmmain
             cmdImportPSD.Enabled = GTMain.Licensing.PSDImport
             ' The render window is built on the preview handle before CreateNew, because
             ' UpdateInstance binds the instance to m_Window.
-            Dim h As IntPtr = pctPreview.Handle
-            m_Window = New HwndWindow(h)
+            m_Window = New HwndWindow(pctPreview.Handle)
             ' Nothing for an enum parameter passes the default GraphicsFormat value.
             CreateNew(Nothing)
             UpdateTitle()
@@ -152,8 +150,7 @@ Partial Public Class frmmain
             ' Exactly one command-line argument is taken as a file to open. Any other count opens
             ' nothing.
             If My.Application.CommandLineArgs.Count = 1 Then
-                Dim f As String = My.Application.CommandLineArgs(0)
-                OpenDocument(f)
+                OpenDocument(My.Application.CommandLineArgs(0))
             End If
         Catch ex As Exception
             ' A startup failure is reported and then the process ends at once.
@@ -231,8 +228,8 @@ Partial Public Class frmmain
     ''' scaled to ±1000 and clamped. For example, a pan of 270 on a 1080-high document gives 270 /
     ''' 540 * 1000 = 500. The result is rounded to an Integer on return.
     ''' </summary>
-    Public Function ScrollFromPan(z As Single, y As Boolean) As Integer
-        Dim value As Single = z
+    Public Function ScrollFromPan(pan As Single, y As Boolean) As Integer
+        Dim value As Single = pan
         If m_Instance Is Nothing Then Return 0
         If y Then
             value /= (m_Instance.Size.Height / 2)
@@ -339,7 +336,7 @@ Partial Public Class frmmain
     End Sub
     Private Sub toolRectangle_Click(sender As Object, e As EventArgs) Handles toolRectangle.Click, toolImage.Click, toolEllipse.Click, toolText3D.Click, toolTicker.Click, toolText.Click, toolCursor.Click, toolTriangle.Click, toolRightTriangle.Click, toolQRCode.Click
         Dim l As LayerObject
-        Dim control As ToolStripButton
+        Dim tool As ToolStripButton
         Try
             l = oObjects.GetFirstSelectedLayer()
             ' Does nothing when no layer is selected.
@@ -355,13 +352,13 @@ Partial Public Class frmmain
                     End If
                     l.Composition.Editor.ClearPendingObject()
                 Else
-                    control = DirectCast(sender, ToolStripButton)
+                    tool = DirectCast(sender, ToolStripButton)
                     UncheckAllTools()
                     l = oObjects.GetFirstSelectedLayer()
                     ' The button's Text is passed as the object type to create. Renaming a tool
                     ' button changes what the editor is asked to create.
-                    l.Composition.Editor.CreateObject = control.Text
-                    control.Checked = True
+                    l.Composition.Editor.CreateObject = tool.Text
+                    tool.Checked = True
                 End If
             End If
         Catch ex As Exception
@@ -369,8 +366,8 @@ Partial Public Class frmmain
         End Try
     End Sub
     Private Sub UncheckAllTools()
-        For Each osc As ToolStripButton In tControls.Items
-            osc.Checked = False
+        For Each tool As ToolStripButton In tControls.Items
+            tool.Checked = False
         Next
     End Sub
     Private Sub UpdateTitle()
@@ -463,26 +460,24 @@ Partial Public Class frmmain
     ''' and file name stay as they were.
     ''' </summary>
     Private Sub OpenDocument(szFilename As String)
-        Dim inst As GraphicsInstance
-        inst = GTMain.Factory.OpenInstance(szFilename)
-        UpdateInstance(inst)
+        UpdateInstance(GTMain.Factory.OpenInstance(szFilename))
         m_Filename = szFilename
         oObjects.Clear()
         UpdateTitle()
         AddRecent(szFilename)
     End Sub
     Private Sub AddRecent(szFilename As String)
-        Dim w As New GraphicsSettings
-        w.AddRecent(szFilename)
-        w.Save()
+        Dim settings As New GraphicsSettings
+        settings.AddRecent(szFilename)
+        settings.Save()
         RefreshRecent()
     End Sub
     Private Sub RefreshRecent()
         ' The old items are disposed along with their Click handlers before the menu is rebuilt.
         rAppMenu.RightPaneItems.ClearAndDisposeItems()
         Dim ra() As String
-        Dim w As New GraphicsSettings
-        ra = w.GetRecent()
+        Dim settings As New GraphicsSettings
+        ra = settings.GetRecent()
         For i As Integer = 0 To ra.Length - 1
             Dim t As String
             t = ra(i)
@@ -523,11 +518,9 @@ Partial Public Class frmmain
                 sel.DefaultExt = ".psd"
                 sel.Filter = "Photoshop 文档 *.psd|*.psd"
                 If sel.ShowDialog() = DialogResult.OK Then
-                    Dim ng As String
-                    ng = PSDImport.Import(sel.FileName)
-                    Dim inst As GraphicsInstance
-                    inst = GTMain.Factory.OpenInstance(ng)
-                    UpdateInstance(inst)
+                    Dim gtxmlPath As String
+                    gtxmlPath = PSDImport.Import(sel.FileName)
+                    UpdateInstance(GTMain.Factory.OpenInstance(gtxmlPath))
                     ' The imported document has no file name, so Save asks for one instead of
                     ' writing to the file produced by the import.
                     m_Filename = ""
@@ -559,13 +552,11 @@ Partial Public Class frmmain
         End Try
     End Sub
     Private Sub tbZoom_ValueChanged(sender As Object, e As EventArgs) Handles tbZoom.ValueChanged
-        Dim d As Single
         ' The track bar is in percent, so 150 gives zoom 1.5.
-        d = tbZoom.Value / 100
-        m_PanZoom.Z = d
+        m_PanZoom.Z = tbZoom.Value / 100
         ResizePreview()
     End Sub
-    Private Sub pctPreview_Paint(sender As Object, e As PaintEventArgs) Handles pctPreview.Rendered
+    Private Sub pctPreview_Rendered(sender As Object, e As PaintEventArgs) Handles pctPreview.Rendered
         If m_Instance IsNot Nothing Then
             m_Instance.Invalidate()
         End If
@@ -662,9 +653,7 @@ Partial Public Class frmmain
     ''' </summary>
     Private Sub ContentHScroll_Scroll(sender As Object, e As EventArgs) Handles ContentHScroll.Scroll
         If IsUpdating() = False Then
-            Dim d As Single
-            d = PanFromScroll(ContentHScroll.Value, False)
-            m_PanZoom.X = d
+            m_PanZoom.X = PanFromScroll(ContentHScroll.Value, False)
             ResizePreview()
         End If
     End Sub
@@ -673,9 +662,7 @@ Partial Public Class frmmain
     ''' </summary>
     Private Sub ContentVScroll_ValueChanged(sender As Object, e As EventArgs) Handles ContentVScroll.ValueChanged
         If IsUpdating() = False Then
-            Dim d As Single
-            d = PanFromScroll(ContentVScroll.Value, True)
-            m_PanZoom.Y = d
+            m_PanZoom.Y = PanFromScroll(ContentVScroll.Value, True)
             ResizePreview()
         End If
     End Sub

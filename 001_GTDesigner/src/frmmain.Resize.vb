@@ -36,8 +36,8 @@ Partial Public Class frmmain
                         ' The resize runs on a separate composition built from this snapshot, so
                         ' the open instance is left unchanged if resizing throws.
                         Dim dv As GraphicsDocumentXML = m_Instance.Composition.ToDocument
-                        Using ribbondummyfactory As New DummyFactory
-                            Using com As New GraphicsComposition(ribbondummyfactory.Device, dv)
+                        Using factory As New DummyFactory
+                            Using com As New GraphicsComposition(factory.Device, dv)
                                 com.Resize(size)
                                 ' Take the resized document before the composition and its dummy
                                 ' device are disposed at the end of these Using blocks.
@@ -52,8 +52,8 @@ Partial Public Class frmmain
                     End If
                 End Using
             End If
-        Catch exx As Exception
-            UIHelper.ShowError(exx, "调整大小")
+        Catch ex As Exception
+            UIHelper.ShowError(ex, "调整大小")
         End Try
     End Sub
 

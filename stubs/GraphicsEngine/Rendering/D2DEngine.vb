@@ -48,17 +48,17 @@ Namespace D2DEngine
             Dim cw As Integer = m_ClientSize.Width, ch As Integer = m_ClientSize.Height
             If cw <= 1 OrElse ch <= 1 OrElse m_Control.IsDisposed Then Exit Sub
             Dim z As Single = If(panZoom.Z > 0, panZoom.Z, 1)
-            Dim xx As Single, yy As Single
+            Dim boxWidth As Single, boxHeight As Single
             If cw / CSng(ch) >= 16 / 9.0F Then
-                yy = ch : xx = ch / 9.0F * 16
+                boxHeight = ch : boxWidth = ch / 9.0F * 16
             Else
-                xx = cw : yy = cw / 16.0F * 9
+                boxWidth = cw : boxHeight = cw / 16.0F * 9
             End If
-            xx *= z : yy *= z
-            Dim sx As Single = (xx - 1) / Math.Max(1, frame.Width - 1)
-            Dim sy As Single = (yy - 1) / Math.Max(1, frame.Height - 1)
-            Dim ox As Single = (cw - xx) / 2 - panZoom.X * sx
-            Dim oy As Single = (ch - yy) / 2 - panZoom.Y * sy
+            boxWidth *= z : boxHeight *= z
+            Dim sx As Single = (boxWidth - 1) / Math.Max(1, frame.Width - 1)
+            Dim sy As Single = (boxHeight - 1) / Math.Max(1, frame.Height - 1)
+            Dim ox As Single = (cw - boxWidth) / 2 - panZoom.X * sx
+            Dim oy As Single = (ch - boxHeight) / 2 - panZoom.Y * sy
             Using buffer As New Bitmap(cw, ch)
                 Using g As Graphics = Graphics.FromImage(buffer)
                     g.Clear(Color.FromArgb(40, 40, 40))

@@ -63,7 +63,7 @@ Namespace GraphicsEngine
                 Dim rot As Single = o.Transform.Rotate.Z
                 If rot <> 0 Then
                     g.TranslateTransform(r.X + r.Width / 2, r.Y + r.Height / 2)
-                    g.RotateTransform(CSng(rot * 180 / Math.PI))
+                    g.RotateTransform(GraphicsHelper.RadiansToDegrees(rot))
                     g.TranslateTransform(-(r.X + r.Width / 2), -(r.Y + r.Height / 2))
                 End If
                 GraphicsEffectRenderer.ApplyTransform(g, o, r)
@@ -71,7 +71,7 @@ Namespace GraphicsEngine
                 If cr <> New GraphicsRange(0, 1, 0, 1) Then
                     GraphicsEffectRenderer.ClipTo(g, New RectangleF(r.X + r.Width * cr.X0, r.Y + r.Height * cr.Y0, r.Width * (cr.X1 - cr.X0), r.Height * (cr.Y1 - cr.Y0)))
                 End If
-                Dim draw As Action(Of Graphics, Single, Nullable(Of Color)) = Sub(gg, aa, tint) GraphicsEffectRenderer.DrawFlipped(gg, o, r, Sub(fg) DrawContent(fg, o, r, a * aa, tint))
+                Dim draw As Action(Of Graphics, Single, Nullable(Of Color)) = Sub(target, alphaScale, tint) GraphicsEffectRenderer.DrawFlipped(target, o, r, Sub(flipped) DrawContent(flipped, o, r, a * alphaScale, tint))
                 GraphicsEffectRenderer.DrawShadows(g, o, r, draw)
                 draw(g, 1, Nothing)
                 GraphicsEffectRenderer.DrawReflections(g, o, r, draw)
