@@ -86,16 +86,14 @@ Public Class GraphicsSettings
     ''' </summary>
     Public Sub AddRecent(ByVal szFilename As String)
         Dim l As New List(Of String)
-        Dim arr As String() = GetRecent()
-        l.AddRange(arr)
+        l.AddRange(GetRecent())
         RemoveCaseInsensitive(l, szFilename)
         l.Insert(0, szFilename)
         SetStringArray("Recent", l.ToArray)
     End Sub
     Public Sub RemoveRecent(ByVal szFilename As String)
         Dim l As New List(Of String)
-        Dim arr As String() = GetRecent()
-        l.AddRange(arr)
+        l.AddRange(GetRecent())
         RemoveCaseInsensitive(l, szFilename)
         SetStringArray("Recent", l.ToArray)
     End Sub
@@ -117,8 +115,7 @@ Public Class GraphicsSettings
         SetStringArray("Recent", s)
     End Sub
     Public Sub ClearRecent()
-        Dim l As New List(Of String)
-        SetStringArray("Recent", l.ToArray)
+        SetStringArray("Recent", New String() {})
     End Sub
 
     Public Sub Save()

@@ -114,7 +114,7 @@ Public Class UIColorDialog
     ''' alpha is not passed on.
     ''' </summary>
     Private Function SetBrightness(ByVal c As Color, ByVal brightness As Single) As Color
-        Dim r As Single, g As Single, b As Single
+        Dim r As Single
         Dim cols() As Single = New Single() {c.R, c.G, c.B}
         For i As Integer = 0 To cols.Length - 1
             r = cols(i)
@@ -131,7 +131,7 @@ Public Class UIColorDialog
     ''' 0, 0) becomes (255, 64, 64).
     ''' </summary>
     Private Function AddBrightness(ByVal c As Color, ByVal brightness As Single) As Color
-        Dim r As Single, g As Single, b As Single
+        Dim r As Single
         Dim cols() As Single = New Single() {c.R, c.G, c.B}
         For i As Integer = 0 To cols.Length - 1
             r = cols(i)
@@ -153,8 +153,7 @@ Public Class UIColorDialog
     Dim m_RecentColors As Color()
 
     Private Sub sliderR_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles sliderR.ValueChanged, sliderG.ValueChanged, sliderB.ValueChanged, sliderA.ValueChanged
-        Dim clr As Color = Color.FromArgb(sliderA.Value, sliderR.Value, sliderG.Value, sliderB.Value)
-        m_Color = clr
+        m_Color = Color.FromArgb(sliderA.Value, sliderR.Value, sliderG.Value, sliderB.Value)
 
         BeginUpdate()
         UpdateHSV()
@@ -296,8 +295,7 @@ Public Class UIColorDialog
     End Sub
 
     Private Sub pPalette_ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles pPalette.ColorChanged, pRecent.ColorChanged
-        Dim o As UIColorPalette = CType(sender, UIColorPalette)
-        Color = CType(sender.SelectedColor, Color)
+        Color = CType(sender, UIColorPalette).SelectedColor
     End Sub
 
     ''' <summary>

@@ -18,7 +18,7 @@ Public Class frmFontDialog
     ''' <summary>
     ''' EditFont must be set before the form is shown, because Load reads m_Font directly.
     ''' </summary>
-    Private Sub frmTitleFont_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
+    Private Sub frmFontDialog_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         Call ThemeManager.SetupForm(Me)
 
         Call FillFonts()
@@ -91,8 +91,7 @@ Public Class frmFontDialog
             Try
                 ' If the family cannot be built as a 14 pt Windows font, the item keeps the list's
                 ' default font.
-                Dim mFont As New Font(mFontInfo.FamilyName, 14)
-                itmAdd.Font = mFont
+                itmAdd.Font = New Font(mFontInfo.FamilyName, 14)
             Catch ex As Exception
 
             End Try
