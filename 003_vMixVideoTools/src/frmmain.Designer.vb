@@ -120,7 +120,7 @@ Partial Class frmmain
         Me.cmdDest.ForeColor = System.Drawing.Color.White
         Me.cmdDest.Location = New System.Drawing.Point(729, 129)
         Me.cmdDest.Name = "cmdDest"
-        Me.cmdDest.PaletteMode = vMixVideoTools.UIDesignTools.DGVPaletteMode.Default
+        Me.cmdDest.PaletteMode = vMixVideoTools.PaletteMode.[Default]
         Me.cmdDest.Size = New System.Drawing.Size(135, 27)
         Me.cmdDest.TabIndex = 7
         Me.cmdDest.Text = "浏览"
@@ -138,7 +138,7 @@ Partial Class frmmain
         Me.cmdBrowseSource.ForeColor = System.Drawing.Color.White
         Me.cmdBrowseSource.Location = New System.Drawing.Point(729, 91)
         Me.cmdBrowseSource.Name = "cmdBrowseSource"
-        Me.cmdBrowseSource.PaletteMode = vMixVideoTools.UIDesignTools.DGVPaletteMode.Default
+        Me.cmdBrowseSource.PaletteMode = vMixVideoTools.PaletteMode.[Default]
         Me.cmdBrowseSource.Size = New System.Drawing.Size(135, 27)
         Me.cmdBrowseSource.TabIndex = 6
         Me.cmdBrowseSource.Text = "浏览"
@@ -156,7 +156,7 @@ Partial Class frmmain
         Me.cmdConvert.ForeColor = System.Drawing.Color.White
         Me.cmdConvert.Location = New System.Drawing.Point(729, 188)
         Me.cmdConvert.Name = "cmdConvert"
-        Me.cmdConvert.PaletteMode = vMixVideoTools.UIDesignTools.DGVPaletteMode.Default
+        Me.cmdConvert.PaletteMode = vMixVideoTools.PaletteMode.[Default]
         Me.cmdConvert.Size = New System.Drawing.Size(135, 40)
         Me.cmdConvert.TabIndex = 3
         Me.cmdConvert.Text = "转换"
