@@ -67,16 +67,13 @@ Public Class frmmain
     End Sub
 
     Public Function GetProfile() As VCProResProfile
-        Select Case CStr(cboProfile.SelectedItem)
-            Case Else
-                For Each profile As VCProResProfile In [Enum].GetValues(GetType(VCProResProfile))
-                    If CStr(cboProfile.SelectedItem) = profile.ToString() Then
-                        Return profile
-                    End If
-                Next
+        For Each profile As VCProResProfile In [Enum].GetValues(GetType(VCProResProfile))
+            If CStr(cboProfile.SelectedItem) = profile.ToString() Then
+                Return profile
+            End If
+        Next
 
-                Return VCProResProfile.proresProxy_lt
-        End Select
+        Return VCProResProfile.proresProxy_lt
     End Function
 
     Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click
@@ -240,9 +237,7 @@ Public Class frmmain
 
 
     Private Sub cboProfile_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cboProfile.SelectedIndexChanged
-        Dim profile As VCProResProfile = GetProfile()
-
-        My.Settings.LastQuality = CInt(profile)
+        My.Settings.LastQuality = CInt(GetProfile())
         My.Settings.Save()
     End Sub
 
