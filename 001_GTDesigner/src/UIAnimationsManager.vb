@@ -26,7 +26,7 @@ Partial Public Class UIAnimationsManager
     Private m_DirectionGroup As RibbonGroup
     Private WithEvents m_Direction As UIDirection
     Private m_Options As RibbonGroup
-    Private m_OptionsContinous As RibbonGroup
+    Private m_OptionsContinuous As RibbonGroup
     Private m_Transitions As RibbonGroup
     Private m_TransitionIndexToggles As RibbonToggleButton()
     Private WithEvents m_Previous As RibbonButton
@@ -47,8 +47,7 @@ Partial Public Class UIAnimationsManager
         If Not Updating Then
             Dim b As RibbonToggleButton = CType(sender, RibbonToggleButton)
             If b.Pressed Then
-                Dim i As Integer = CType(b.Tag, Integer)
-                m_CurrentIndex = i
+                m_CurrentIndex = CType(b.Tag, Integer)
                 UpdateUI()
             End If
         End If
@@ -87,7 +86,7 @@ Partial Public Class UIAnimationsManager
         m_Enabled = enabled
         m_Transitions = gTransitions
         m_Options = options
-        m_OptionsContinous = optionsC
+        m_OptionsContinuous = optionsC
         m_TransitionIndexToggles = transitionIndexToggles
         ' Each toggle's Tag holds its position, which becomes m_CurrentIndex when the toggle is
         ' pressed.
@@ -250,7 +249,7 @@ Partial Public Class UIAnimationsManager
     ''' Changing the event resets the slot to 0. The gallery is refilled before UpdateUI because the
     ''' compatible animation types depend on the event type.
     ''' </summary>
-    Private Sub cboTransition_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_EventType.SelectedIndexChanged
+    Private Sub m_EventType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_EventType.SelectedIndexChanged
         If Updating Then Return
 
         Dim item As RibbonItem = m_EventType.SelectedItem
@@ -427,7 +426,7 @@ Partial Public Class UIAnimationsManager
 
             ' Previous and Next are shown only for stages within the Show..ShowFinished range that
             ' m_Next_Click walks through.
-            If CInt(m_CurrentEvent.EventType) >= CInt(GraphicsEventType.Show) And CInt(m_CurrentEvent.EventType) <= CInt(GraphicsEventType.ShowFinished) Then
+            If m_CurrentEvent.EventType >= GraphicsEventType.Show And m_CurrentEvent.EventType <= GraphicsEventType.ShowFinished Then
                 m_Previous.Visible = True
                 m_Next.Visible = True
             Else
@@ -448,7 +447,7 @@ Partial Public Class UIAnimationsManager
         Else
             m_Transitions.Enabled = False
             m_Options.Visible = False
-            m_OptionsContinous.Visible = False
+            m_OptionsContinuous.Visible = False
         End If
 
         EndUpdate()
@@ -462,9 +461,9 @@ Partial Public Class UIAnimationsManager
     Private Sub UpdateOptionsVisibility()
         If GraphicsStoryboard.GetAnimationBuilderType(m_CurrentEvent.EventType) = GraphicsAnimationBuilderType.Continuous Then
             If m_CurrentTransition Is Nothing OrElse m_CurrentTransition.DisplayName = "无" Then
-                m_OptionsContinous.Visible = False
+                m_OptionsContinuous.Visible = False
             Else
-                m_OptionsContinous.Visible = True
+                m_OptionsContinuous.Visible = True
             End If
             m_Options.Visible = False
             m_PlayStop.Visible = False
@@ -476,7 +475,7 @@ Partial Public Class UIAnimationsManager
             Else
                 m_Options.Visible = True
             End If
-            m_OptionsContinous.Visible = False
+            m_OptionsContinuous.Visible = False
             m_PlayStop.Visible = True
             m_PlayStopTB.Visible = True
 
@@ -484,7 +483,7 @@ Partial Public Class UIAnimationsManager
             m_ExtraGroup.Visible = False
             Dim r As RevealTransition = GetRevealTransition()
             If r IsNot Nothing Then
-                If CType(r, DirectionBuilder).Direction = GraphicsDirection.roll Then
+                If r.Direction = GraphicsDirection.roll Then
                     m_ExtraGroup.Visible = True
                     UIHelper.FillComboFromEnum(m_Axis, r.CenterAxis, r.CenterAxis)
                 End If
@@ -595,8 +594,7 @@ Partial Public Class UIAnimationsManager
                 m_Speed.Value = animationBuilder.Speed
                 UIHelper.FillComboFromEnum(m_Style, animationBuilder.Interpolation, animationBuilder.Interpolation)
                 If TypeOf (animationBuilder) Is DirectionBuilder Then
-                    Dim d As DirectionBuilder = CType(animationBuilder, DirectionBuilder)
-                    m_Direction.Direction = d.Direction
+                    m_Direction.Direction = CType(animationBuilder, DirectionBuilder).Direction
                     m_DirectionGroup.Enabled = True
                 End If
             End If
@@ -703,7 +701,7 @@ Partial Public Class UIAnimationsManager
     End Sub
 
     ''' <summary>
-    ''' Selecting the first event outside an update fires cboTransition_SelectedIndexChanged, which
+    ''' Selecting the first event outside an update fires m_EventType_SelectedIndexChanged, which
     ''' loads that event into the UI.
     ''' </summary>
     Private Sub ResetTimelineUI()
@@ -764,43 +762,43 @@ Partial Public Class UIAnimationsManager
     ''' Begins and commits in one call, for changes recorded before they are applied.
     ''' </summary>
     Private Sub AddAnimationUndo(ByVal desc As String, ByVal o As GraphicsObject, ByVal t As GraphicsEditorChangeStoryboardType)
-        Dim story As GraphicsEditorUndo = GetEditorUndo()
-        If story Is Nothing Then Return
+        Dim undo As GraphicsEditorUndo = GetEditorUndo()
+        If undo Is Nothing Then Return
 
-        story.Begin(desc)
-        story.Add(o.OwnerComposition.GetRootComposition, o.Name, m_CurrentEvent, m_CurrentIndex, t)
-        story.Commit(False)
+        undo.Begin(desc)
+        undo.Add(o.OwnerComposition.GetRootComposition, o.Name, m_CurrentEvent, m_CurrentIndex, t)
+        undo.Commit(False)
     End Sub
 
     Private Sub AddAnimationUndo(ByVal desc As String, ByVal o As GraphicsObject(), ByVal t As GraphicsEditorChangeStoryboardType)
-        Dim story As GraphicsEditorUndo = GetEditorUndo()
-        If story Is Nothing Then Return
+        Dim undo As GraphicsEditorUndo = GetEditorUndo()
+        If undo Is Nothing Then Return
 
-        story.Begin(desc)
+        undo.Begin(desc)
         For Each a As GraphicsObject In o
-            story.Add(a.OwnerComposition.GetRootComposition, a.Name, m_CurrentEvent, m_CurrentIndex, t)
+            undo.Add(a.OwnerComposition.GetRootComposition, a.Name, m_CurrentEvent, m_CurrentIndex, t)
         Next
-        story.Commit(False)
+        undo.Commit(False)
     End Sub
 
     ''' <summary>
     ''' Leaves the undo transaction open. It must be paired with CommitAnimationUndo.
     ''' </summary>
     Private Sub BeginAnimationUndo(ByVal desc As String, ByVal o As GraphicsObject(), ByVal t As GraphicsEditorChangeStoryboardType)
-        Dim story As GraphicsEditorUndo = GetEditorUndo()
-        If story Is Nothing Then Return
+        Dim undo As GraphicsEditorUndo = GetEditorUndo()
+        If undo Is Nothing Then Return
 
-        story.Begin(desc)
+        undo.Begin(desc)
         For Each a As GraphicsObject In o
-            story.Add(a.OwnerComposition.GetRootComposition, a.Name, m_CurrentEvent, m_CurrentIndex, t)
+            undo.Add(a.OwnerComposition.GetRootComposition, a.Name, m_CurrentEvent, m_CurrentIndex, t)
         Next
     End Sub
 
     Private Sub CommitAnimationUndo()
-        Dim story As GraphicsEditorUndo = GetEditorUndo()
-        If story Is Nothing Then Return
+        Dim undo As GraphicsEditorUndo = GetEditorUndo()
+        If undo Is Nothing Then Return
 
-        story.Commit(False)
+        undo.Commit(False)
     End Sub
 
     Private Sub m_Gallery_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_Gallery.SelectedIndexChanged

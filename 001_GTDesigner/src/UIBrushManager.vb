@@ -202,17 +202,15 @@ Public Class UIBrushManager : Inherits UIManagerBase
         Else
             SetGroups(False)
         End If
-        Dim br = m_Brush
-        If br IsNot Nothing Then
+        If m_Brush IsNot Nothing Then
             ' The alpha picker is enabled only for solid colors and stays disabled for every other
             ' brush type.
             m_ColorPickerAlphaHost.Enabled = False
-            Select Case br.Type
+            Select Case m_Brush.Type
                 Case GraphicsEngine.GraphicsBrushType.Color
                     m_Menu.Text = "Color"
                     m_Menu.SmallImage = My.Resources.color16b
-                    Dim c As GraphicsEngine.ColorF = m_Brush.Color
-                    SetColorUI(c)
+                    SetColorUI(m_Brush.Color)
                     m_ColorPickerAlphaHost.Enabled = True
                 Case GraphicsEngine.GraphicsBrushType.LinearGradient, GraphicsEngine.GraphicsBrushType.RadialGradient
                     m_Menu.Text = "渐变"

@@ -77,8 +77,8 @@ Public Class UIDragNumberBox
 
     ReadOnly Property IsValueValid As Boolean
         Get
-            Dim Value As Single = 0
-            Return Single.TryParse(txtValue.Text, Value)
+            Dim parsed As Single = 0
+            Return Single.TryParse(txtValue.Text, parsed)
 
         End Get
     End Property

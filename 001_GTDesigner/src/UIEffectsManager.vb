@@ -22,7 +22,7 @@ Public Class UIEffectsManager : Inherits UIManagerBase
     Private m_Tab As C1.Win.C1Ribbon.RibbonTab
     Private m_Preview As GraphicsEngine.GraphicsPreview
     Private Const CROP_MAX As Single = 100
-    Public Sub New(ByVal p As GraphicsEngine.GraphicsPreview, ByVal t As RibbonTab, ByVal skewX As UITrackBarControlHost, ByVal skewY As UITrackBarControlHost, ByVal mnuref As RibbonGallery, ByVal shgal As RibbonGallery, ByVal flipVertical As RibbonCheckBox, ByVal flipHorizontal As RibbonCheckBox, ByVal msk As RibbonMenu, ByVal opacity As UITrackBarControlHost, ByVal crop() As UITrackTextBar, ByVal cropFeather As UITrackTextBar, ByVal cropReset As RibbonButton, ByVal skewReset As RibbonButton)
+    Public Sub New(ByVal p As GraphicsEngine.GraphicsPreview, ByVal t As RibbonTab, ByVal skewX As UITrackBarControlHost, ByVal skewY As UITrackBarControlHost, ByVal reflectionGallery As RibbonGallery, ByVal shadowGallery As RibbonGallery, ByVal flipVertical As RibbonCheckBox, ByVal flipHorizontal As RibbonCheckBox, ByVal mask As RibbonMenu, ByVal opacity As UITrackBarControlHost, ByVal crop() As UITrackTextBar, ByVal cropFeather As UITrackTextBar, ByVal cropReset As RibbonButton, ByVal skewReset As RibbonButton)
         m_Preview = p
         m_Tab = t
         m_SkewX = skewX.Control
@@ -33,13 +33,13 @@ Public Class UIEffectsManager : Inherits UIManagerBase
         ConfigureTrackbar("", m_Opacity, 0, CROP_MAX, 0)
         m_SkewReset = skewReset
         m_CropReset = cropReset
-        m_ReflectionGallery = mnuref
+        m_ReflectionGallery = reflectionGallery
         m_ReflectionGallery.Items.Clear()
         AddReflectionOption("无", 0.0F)
         AddReflectionOption("小", 0.25F)
         AddReflectionOption("一半", 0.5F)
         AddReflectionOption("完整", 1.0F)
-        m_ShadowGallery = shgal
+        m_ShadowGallery = shadowGallery
         m_ShadowGallery.Items.Clear()
         AddShadowOption("无", GraphicsVector2.Zero, 0)
         AddShadowOption("小发光", New GraphicsVector2(0, 0), 3)
@@ -58,7 +58,7 @@ Public Class UIEffectsManager : Inherits UIManagerBase
         CreateColorPicker(m_ShadowGallery.MenuItems)
         m_FlipVertical = flipVertical
         m_FlipHorizontal = flipHorizontal
-        m_Mask = msk
+        m_Mask = mask
         ' The crop array must hold at least four bars, in the order X0, X1, Y0, Y1.
         m_CropX0 = crop(0)
         m_CropX1 = crop(1)
@@ -188,8 +188,7 @@ Public Class UIEffectsManager : Inherits UIManagerBase
         End If
     End Sub
     Private Function GetEffect(ByVal o As GraphicsObject, ByVal p As GraphicsEffectProperties) As GraphicsEffect
-        Dim val As GraphicsEffect = GetEffect(o, p.Type, p.Mode)
-        Return val
+        Return GetEffect(o, p.Type, p.Mode)
     End Function
     Protected Overrides Sub UpdateUI()
         BeginUpdate()
@@ -313,9 +312,9 @@ Public Class UIEffectsManager : Inherits UIManagerBase
             Dim ge As GraphicsEffect = GetEffect(o, p)
             ' An undo step is recorded only when there is a non-zero skew to clear. The effect
             ' stays in the list with a zero angle. Only the slider path removes it.
-            If ge IsNot Nothing AndAlso ge.Angle <> New GraphicsVector2(0, 0) Then
+            If ge IsNot Nothing AndAlso ge.Angle <> GraphicsVector2.Zero Then
                 AddUndo("SkewReset")
-                ge.Angle = New GraphicsVector2(0, 0)
+                ge.Angle = GraphicsVector2.Zero
                 UpdateUI()
             End If
         End If
@@ -488,18 +487,18 @@ Public Class UIEffectsManager : Inherits UIManagerBase
         Dim o As GraphicsObject = Me.GetFirstObject
         If o IsNot Nothing Then
             Dim c As GraphicsCrop = o.Crop
-            Dim cr As GraphicsProperty = c.GetProperty("Range")
-            Dim cf As GraphicsProperty = c.GetProperty("Feather")
-            Dim cur As GraphicsRange = CType(cr.StaticValue, GraphicsRange)
-            Dim crdf As GraphicsRange = CType(cr.DefaultValue, GraphicsRange)
-            Dim cfr As GraphicsRange = CType(cf.StaticValue, GraphicsRange)
-            Dim cfrdf As GraphicsRange = CType(cf.DefaultValue, GraphicsRange)
+            Dim rangeProperty As GraphicsProperty = c.GetProperty("Range")
+            Dim featherProperty As GraphicsProperty = c.GetProperty("Feather")
+            Dim range As GraphicsRange = CType(rangeProperty.StaticValue, GraphicsRange)
+            Dim rangeDefault As GraphicsRange = CType(rangeProperty.DefaultValue, GraphicsRange)
+            Dim feather As GraphicsRange = CType(featherProperty.StaticValue, GraphicsRange)
+            Dim featherDefault As GraphicsRange = CType(featherProperty.DefaultValue, GraphicsRange)
             ' An undo step is recorded only if either the range or the feather differs from its
             ' default.
-            If cur <> crdf Or cfr <> cfrdf Then
+            If range <> rangeDefault Or feather <> featherDefault Then
                 AddUndo("CropReset")
-                cr.Value = crdf
-                cf.Value = cfrdf
+                rangeProperty.Value = rangeDefault
+                featherProperty.Value = featherDefault
                 UpdateUI()
             End If
         End If

@@ -108,8 +108,8 @@ Public Class UIGradientSlider
             Dim rect As Rectangle = GetDragRectangle()
             ' The pixel delta becomes a fraction of the track width. With a width of 200, a
             ' move of 10 px adds 0.05. The result is then clamped to 0..1.
-            Dim fSingle As Single = iDiffX * (1 / rect.Width)
-            Dim fNew As Single = m_Drag.Position + fSingle
+            Dim delta As Single = iDiffX * (1 / rect.Width)
+            Dim fNew As Single = m_Drag.Position + delta
             If fNew > 1.0F Then fNew = 1.0F
             If fNew < 0.0F Then fNew = 0.0F
             m_Drag.Position = fNew

@@ -55,13 +55,13 @@ Public Class UITextManager
         End If
         Dim obj As TextObjectBase = GetTextObject()
         If obj IsNot Nothing Then
-            Dim temp As Single = 0
+            Dim fontSize As Single = 0
             ' Text that does not parse, such as an empty box, changes nothing and records no undo.
             ' Every text that does parse is applied at once, so typing 12 sets 1 and then 12, each
             ' in its own undo step.
-            If (Single.TryParse(m_Size.Text, temp) = True) Then
+            If (Single.TryParse(m_Size.Text, fontSize) = True) Then
                 Using us As IDisposable = CreateUndo("字号")
-                    obj.FontSize = temp
+                    obj.FontSize = fontSize
                 End Using
             End If
         End If
@@ -103,9 +103,8 @@ Public Class UITextManager
                     SetHAlignToggle(m_Justify)
             End Select
 
-            Dim ts As GraphicsFontStyle = obj.FontStyle
             ' Only Regular and Italic set the toggle. Any other style leaves it as it was.
-            Select Case ts
+            Select Case obj.FontStyle
                 Case GraphicsFontStyle.Regular
                     Me.m_Italic.Pressed = False
                 Case GraphicsFontStyle.Italic
@@ -129,8 +128,7 @@ Public Class UITextManager
                 Me.m_WordWrapping.Pressed = False
             End If
 
-            Dim rtlVal As GraphicsReadingDirection = obj.ReadingDirection
-            If (rtlVal = GraphicsReadingDirection.FlowDirectionRightToLeft) Then
+            If (obj.ReadingDirection = GraphicsReadingDirection.FlowDirectionRightToLeft) Then
                 Me.m_RTL.Pressed = True
             Else
                 Me.m_RTL.Pressed = False
@@ -161,9 +159,9 @@ Public Class UITextManager
             ' The auto-size menu is synced only for TextObject. For other text objects its buttons
             ' keep their previous state.
             If (TypeOf obj Is TextObject) Then
-                Dim to2 As TextObject = DirectCast(obj, TextObject)
+                Dim textObj As TextObject = DirectCast(obj, TextObject)
                 For Each mib As RibbonToggleButton In Me.m_AutoSize.Items
-                    If (mib.Tag = to2.AutoSize) Then
+                    If (mib.Tag = textObj.AutoSize) Then
                         mib.Pressed = True
                     Else
                         mib.Pressed = False
@@ -173,12 +171,12 @@ Public Class UITextManager
 
             ' See http://msdn.microsoft.com/zh-cn/library/5260ytc4(v=vs.80).aspx
             ' LineSpacing 0 The spacing between lines is derived from the font.
-            Dim i1 As Single = obj.LineSpacing
+            Dim lineSpacing As Single = obj.LineSpacing
             ' LineSpacing 0 is shown as 100%. Values in 0..2 map to 0..200 on the slider, for
             ' example 1.25 shows as 125. Values outside that range leave the slider where it was.
-            If (i1 = 0) Then i1 = 1
-            If (i1 >= 0 And i1 <= 2) Then
-                Me.m_LineHeightValue.Value = CInt(i1 * 100)
+            If (lineSpacing = 0) Then lineSpacing = 1
+            If (lineSpacing >= 0 And lineSpacing <= 2) Then
+                Me.m_LineHeightValue.Value = CInt(lineSpacing * 100)
             End If
         Else
             SetGroups(False)
@@ -365,20 +363,19 @@ Public Class UITextManager
             ' the loop touches it.
             Me.AddUndo("文本效果", obj)
 
-            Dim gtdl As GraphicsTextDecorationLocation = GraphicsTextDecorationLocation.Strikethrough
+            Dim location As GraphicsTextDecorationLocation = GraphicsTextDecorationLocation.Strikethrough
             If (sender Is Me.m_Underline) Then
-                gtdl = GraphicsTextDecorationLocation.Underline
+                location = GraphicsTextDecorationLocation.Underline
             End If
 
             Dim mi As RibbonToggleButton = DirectCast(sender, RibbonToggleButton)
-            Dim i As Integer = 0
             Dim list As GraphicsPropertiesList = obj.TextDecorations
-            For i = 0 To list.Count - 1
+            For i As Integer = 0 To list.Count - 1
                 Dim td As GraphicsTextDecoration = DirectCast(list(i), GraphicsTextDecoration)
                 ' Each location is kept at most once. If the button is pressed and the location
                 ' exists, nothing is added. If it is released, only the first match is removed and
                 ' the loop stops, so it never reads past the removed index.
-                If (td.Location = gtdl) Then
+                If (td.Location = location) Then
                     If (mi.Pressed = True) Then
                         Return
                     Else
@@ -392,7 +389,7 @@ Public Class UITextManager
             ' found, so no duplicate is added.
             If (mi.Pressed = True) Then
                 Dim td As New GraphicsTextDecoration
-                td.Location = gtdl
+                td.Location = location
                 list.Add(td)
             End If
         End If
@@ -586,9 +583,7 @@ Public Class UITextManager
             ' The slider shows percent and LineSpacing is a ratio. For example, 150 becomes 1.5.
             ' No undo is created here; BeginChange records one entry, so a whole drag undoes in
             ' one step.
-            Dim a As Single = m_LineHeightValue.Value
-            a = a / 100
-            obj.LineSpacing = a
+            obj.LineSpacing = m_LineHeightValue.Value / 100
         End If
     End Sub
 

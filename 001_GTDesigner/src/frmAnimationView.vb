@@ -21,7 +21,7 @@ Public Class frmAnimationView
         For Each item In aObjects
             For Each storyboard In aStoryboards
 
-                Dim szEvent = New GraphicsEventItem(storyboard.Type, storyboard.DataName)
+                Dim eventItem = New GraphicsEventItem(storyboard.Type, storyboard.DataName)
 
                 Dim aBuilders = storyboard.GetAnimationBuildersForObject(item.Name)
 
@@ -31,27 +31,27 @@ Public Class frmAnimationView
                         Dim ga = aBuilders(i)
                         If TypeOf ga Is NoneTransition Then
                         Else
-                            Dim iitem = lstAnimations.Items.Add(item.Name)
-                            iitem.SubItems.Add(szEvent.ToString)
+                            Dim row = lstAnimations.Items.Add(item.Name)
+                            row.SubItems.Add(eventItem.ToString)
                             ' + binds tighter than &, so the bracket shows the 1-based position:
                             ' the first builder reads (1).
-                            iitem.SubItems.Add("(" & i + 1 & ") " & ga.ToString)
+                            row.SubItems.Add("(" & i + 1 & ") " & ga.ToString)
 
-                            iitem.SubItems.Add(ga.Delay.ToString)
-                            iitem.SubItems.Add(ga.Duration.ToString)
-                            iitem.SubItems.Add(ga.Interpolation.ToString)
+                            row.SubItems.Add(ga.Delay.ToString)
+                            row.SubItems.Add(ga.Duration.ToString)
+                            row.SubItems.Add(ga.Interpolation.ToString)
                             ' Every row gets eight cells, blank ones included, so each value stays
                             ' under its column.
                             If TypeOf ga Is DirectionBuilder Then
                                 Dim dt = DirectCast(ga, DirectionBuilder)
-                                iitem.SubItems.Add(dt.Direction.ToString)
+                                row.SubItems.Add(dt.Direction.ToString)
                             Else
-                                iitem.SubItems.Add("")
+                                row.SubItems.Add("")
                             End If
                             If ga.Reverse Then
-                                iitem.SubItems.Add("反向")
+                                row.SubItems.Add("反向")
                             Else
-                                iitem.SubItems.Add("")
+                                row.SubItems.Add("")
                             End If
                         End If
                     Next

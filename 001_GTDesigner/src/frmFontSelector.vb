@@ -47,7 +47,7 @@ Public Class frmFontSelector
                             newIndex = m_SelectedIndex - 1
                         End If
                         scrollUp = True
-                    ElseIf e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Enter Then
+                    ElseIf e.KeyCode = Keys.Enter Then
                         m_Callback.Invoke(m_SelectedIndex)
                         Me.Close()
                     End If
@@ -152,7 +152,7 @@ Public Class frmFontSelector
         End If
     End Sub
 
-    Private Sub vScroll_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles vertScroll.Scroll
+    Private Sub vertScroll_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles vertScroll.Scroll
         UpdateScroll()
     End Sub
 
@@ -183,7 +183,7 @@ Public Class frmFontSelector
         End If
     End Sub
 
-    Private Sub vScroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles vertScroll.ValueChanged
+    Private Sub vertScroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles vertScroll.ValueChanged
         UpdateScroll()
     End Sub
 
